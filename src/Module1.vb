@@ -569,7 +569,7 @@ Module Module1
         ' Escapes are replaced after substitution, so they also act inside inserted %s values.
         ' "\n" becomes CR LF and "\c" becomes a bare CR.
         Static ef() As String = New String() {"\a", "\b", "\f", "\n", "\c", "\t", "\v", "\p"}
-        Static c() As String = New String() {ControlChars.Bell, ControlChars.Back, ControlChars.FormFeed, ControlChars.NewLine,
+        Static c() As String = New String() {Chr(7), ControlChars.Back, ControlChars.FormFeed, ControlChars.NewLine,
                                              ControlChars.Cr, ControlChars.Tab, ControlChars.VerticalTab, "%"}
         Dim j As Integer
         For j = 0 To ef.Length - 1

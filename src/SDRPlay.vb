@@ -642,4 +642,242 @@ Public Class SDRPlay
 
 #End Region
 
+#Region "Acquisition"
+    Private xi(), xq(), iq() As Int16
+    Private packetpos As Integer
+    Private transBlank As Integer
+    Private errorlog As elog = AddressOf My.Computer.FileSystem.WriteAllText
+
+    ''' <summary>
+    ''' Integrates spectra of inttime seconds and sends them to the datasink until cfg.do_exit. It
+    ''' runs on the UI thread: cfg is passed ByRef, so handlers run by DoEvents stop it and switch
+    ''' background subtraction on the fly. span is the recorded range in Hz around frequency.
+    ''' </summary>
+    Public Sub integrate(ByRef cfg As rspConfig, ByVal inttime As Double, ByVal span As Double, ByVal datapath As String, ByVal tapspath As String, ByVal obs As ObservatoryData)
+        Dim receivers As Integer = If(SwitchedAntennas, 2, 1)
+        Dim df As Double = SampleRate / N
+        Dim channels As Integer = Math.Min(N, Math.Max(1, CInt(span / df)))
+        Dim server As RSS.RSSServer = Nothing, writer As RSS.SPSWriter = Nothing, sidfile As SID = Nothing
+        Dim data(3)() As Byte, results(3)() As Double, row(receivers * channels - 1), sidrow(channels - 1), background() As Double
+        Dim M, slot, count, bgcount, written As Integer
+        Try
+            k = If(cfg.pfb, 4, 1)
+            spec = New SpectralProcessing(N, 4, inttime, k, 4, tapspath)
+            spec.WindowFlag = winflag
+            M = Math.Max(k, CInt(inttime * SampleRate / N))
+            recordindexstart = N \ 2 - channels \ 2
+            recordindexend = recordindexstart + channels - 1
+            obs.ds()
+            Select Case datasink
+                Case DataSinkType.RSS
+                    server = New RSS.RSSServer(8888, channels, df, frequency, 0, If(SwitchedAntennas, RSS.ReceiverType.DualReceiver, RSS.ReceiverType.SingleReceiver), c)
+                    status("Waiting for RSS client on port 8888")
+                    server.WaitForConnection(cfg.do_exit)
+                Case DataSinkType.SPS
+                    writer = New RSS.SPSWriter(Math.Max(1, CInt(StreamingDuration \ M)), channels, True, c, receivers)
+                    writer.freqcent = frequency
+                    writer.freqspan = channels * df
+                Case DataSinkType.SID
+                    sidfile = New SID(frequency + (recordindexstart - N \ 2) * df, frequency + (recordindexend - N \ 2) * df, channels, datapath, inttime, obs)
+            End Select
+            Do Until cfg.do_exit
+                For a As Integer = 0 To receivers - 1
+                    If SwitchedAntennas Then
+                        Antenna = If(a = 0, mir_sdr_RSPII_AntennaSelectT.mir_sdr_RSPII_ANTENNA_A, mir_sdr_RSPII_AntennaSelectT.mir_sdr_RSPII_ANTENNA_B)
+                        readsamples(Nothing, 0, switchedpausesamples)
+                    End If
+                    If data(slot) Is Nothing Then ReDim data(slot)(4 * N * M - 1) : ReDim results(slot)(N - 1)
+                    readsamples(data(slot), 0, N * M)
+                    Dim power() As Double = spec.run(data(slot), results(slot))
+                    slot = (slot + 1) Mod 4
+                    If power Is Nothing Then Continue For
+                    ' Results come back in the order they were handed in: A, B, A, B with switched
+                    ' antennas, and a row goes out once it holds every receiver.
+                    recordspan(power, row, (count Mod receivers) * channels)
+                    If count Mod receivers = 0 Then
+                        For i As Integer = 0 To channels - 1
+                            sidrow(i) = 10 * Math.Log10(power((recordindexstart + i + N \ 2) Mod N))
+                        Next
+                    End If
+                    count += 1
+                    If count Mod receivers <> 0 Then Continue For
+                    If Not cfg.backgroundsubtraction Then
+                        bgcount = 0
+                    ElseIf bgcount < backgroundaveragecount Then
+                        If bgcount = 0 Then ReDim background(row.Length - 1)
+                        bgcount += 1
+                        For i As Integer = 0 To row.Length - 1
+                            background(i) += (row(i) - background(i)) / bgcount
+                        Next
+                    Else
+                        For i As Integer = 0 To row.Length - 1
+                            row(i) -= background(i)
+                        Next
+                    End If
+                    Select Case datasink
+                        Case DataSinkType.RSS
+                            server.spectrum(Offset, RSSScale) = row
+                        Case DataSinkType.SPS
+                            If count = receivers Then writer.dateobs = Now
+                            writer.spectrum(Offset, RSSScale) = row
+                            written += 1
+                            If written = writer.naxis1 Then
+                                writer.dateend = Now
+                                writer.export(obs.data, RSS.RSSBase.datafilename(datapath, writer.dateobs))
+                                writer.dateobs = Now
+                                written = 0
+                            End If
+                        Case DataSinkType.SID
+                            sidfile.spectrum = sidrow
+                    End Select
+                    status(sprintf("Integrating: %d spectra", count \ receivers))
+                Next
+                Application.DoEvents()
+            Loop
+        Finally
+            If spec IsNot Nothing Then spec.close()
+            If server IsNot Nothing Then server.stopall()
+            If writer IsNot Nothing Then writer.close()
+            transPrint()
+            mir_sdr_Uninit()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Takes StreamingDuration frames of N samples, or fewer when cfg.do_exit is set, and then
+    ''' writes them raw (File) or as one spectrum per frame (SPS).
+    ''' </summary>
+    Public Sub stream(ByRef cfg As rspConfig, ByVal span As Double, ByVal datapath As String, ByVal obs As ObservatoryData)
+        Dim starttime As Date = Now
+        Dim framebytes As Integer = 4 * N
+        Dim data(StreamingDuration * framebytes - 1) As Byte
+        Dim taken As Long
+        Try
+            Do While taken < StreamingDuration AndAlso Not cfg.do_exit
+                readsamples(data, taken * framebytes, N)
+                taken += 1
+                If (taken * N) Mod 262144 < N Then
+                    status(sprintf("Streaming: %d\p", CInt(100 * taken \ StreamingDuration)))
+                    Application.DoEvents()
+                End If
+            Loop
+            Select Case datasink
+                Case DataSinkType.File
+                    Using f As New IO.FileStream(RSS.RSSBase.datafilename(datapath, starttime, ".dat"), IO.FileMode.Create)
+                        f.Write(data, 0, taken * framebytes)
+                    End Using
+                Case DataSinkType.SPS
+                    Dim df As Double = SampleRate / N
+                    Dim channels As Integer = Math.Min(N, Math.Max(1, CInt(span / df)))
+                    Dim writer As New RSS.SPSWriter(taken, channels, False, c)
+                    Dim frame(framebytes - 1) As Byte, power(N - 1), row(channels - 1) As Double
+                    writer.freqcent = frequency
+                    writer.freqspan = channels * df
+                    writer.dateobs = starttime
+                    writer.dateend = Now
+                    recordindexstart = N \ 2 - channels \ 2
+                    recordindexend = recordindexstart + channels - 1
+                    ' One slot: run hands back the result of this very call, once its worker is done.
+                    spec = New SpectralProcessing(N, 1, N / SampleRate)
+                    spec.WindowFlag = winflag
+                    For f As Integer = 0 To taken - 1
+                        Buffer.BlockCopy(data, f * framebytes, frame, 0, framebytes)
+                        recordspan(spec.run(frame, power), row, 0)
+                        writer.spectrum(Offset, RSSScale) = row
+                    Next
+                    obs.ds()
+                    writer.export(obs.data, RSS.RSSBase.datafilename(datapath, starttime))
+            End Select
+        Finally
+            If spec IsNot Nothing Then spec.close()
+            transPrint()
+            mir_sdr_Uninit()
+        End Try
+    End Sub
+
+    Private Sub status(ByVal s As String)
+        If statuscallback IsNot Nothing Then statuscallback(s)
+    End Sub
+
+    ''' <summary>
+    ''' Copies the record span of an FFT-ordered power spectrum into row from index start, shifted
+    ''' so that the tuned frequency sits at N \ 2, in dB when LogScale, times logfactor.
+    ''' </summary>
+    Private Sub recordspan(ByVal power() As Double, ByVal row() As Double, ByVal start As Integer)
+        For j As Integer = recordindexstart To recordindexend
+            Dim p As Double = power((j + N \ 2) Mod N)
+            row(start + j - recordindexstart) = logfactor * If(LogScaleVal, 10 * Math.Log10(p), p)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Puts count samples into data from byte offset start as interleaved Int16 I, Q, 4 bytes a
+    ''' sample; data Nothing drops them. Packets don't align with frames, so the rest of a packet
+    ''' is kept for the next call.
+    ''' </summary>
+    Private Sub readsamples(ByVal data() As Byte, ByVal start As Long, ByVal count As Integer)
+        Do While count > 0
+            If xi Is Nothing OrElse packetpos >= samplesperpacket Then readpacket()
+            Dim m As Integer = Math.Min(count, samplesperpacket - packetpos)
+            If data IsNot Nothing Then Buffer.BlockCopy(iq, 4 * packetpos, data, start, 4 * m)
+            packetpos += m
+            start += 4 * m
+            count -= m
+        Loop
+    End Sub
+
+    ''' <summary>
+    ''' Reads one packet, retrying a failed read up to retries times, and passes it through
+    ''' transient excision into iq.
+    ''' </summary>
+    Private Sub readpacket()
+        Dim first As UInt32, grchanged, rfchanged, fschanged As Integer
+        If xi Is Nothing Then ReDim xi(samplesperpacket - 1) : ReDim xq(samplesperpacket - 1) : ReDim iq(2 * samplesperpacket - 1)
+        For attempt As Integer = 0 To retries
+            r = mir_sdr_ReadPacket(xi, xq, first, grchanged, rfchanged, fschanged)
+            If r = mir_sdr_ErrT.mir_sdr_Success Then Exit For
+        Next
+        If r <> mir_sdr_ErrT.mir_sdr_Success Then
+            Dim message As String = sprintf("SDRPlay.readpacket - mir_sdr_ReadPacket error %s after %d retries.", r.ToString, retries)
+            errorlog("SDRPlay.log", Now.ToString("yyyy-MM-dd HH:mm:ss ") & message & vbCrLf, True, System.Text.Encoding.ASCII)
+            Throw New ApplicationException(message)
+        End If
+        For j As Integer = 0 To samplesperpacket - 1
+            excise(xi(j), xq(j))
+            iq(2 * j) = xi(j)
+            iq(2 * j + 1) = xq(j)
+        Next
+        packetpos = 0
+    End Sub
+
+    ''' <summary>
+    ''' Delays each sample by transPre + 1 through ififo and qfifo. A sample whose |I| or |Q|
+    ''' exceeds transThr starts an event that blanks the transPre samples before it and
+    ''' transDuration samples from it on; a trigger while the blanking lasts extends it.
+    ''' </summary>
+    Private Sub excise(ByRef i As Int16, ByRef q As Int16)
+        transTotalSamples += 1
+        If Math.Abs(CInt(i)) > transThr OrElse Math.Abs(CInt(q)) > transThr Then
+            If transBlank = 0 Then
+                transEvents += 1
+                transSamples += transPre
+                Dim oldesti As Int16 = ififo.Dequeue, oldestq As Int16 = qfifo.Dequeue
+                ififo.Clear() : qfifo.Clear()
+                ififo.Enqueue(oldesti) : qfifo.Enqueue(oldestq)
+                For n As Integer = 1 To transPre
+                    ififo.Enqueue(0) : qfifo.Enqueue(0)
+                Next
+            End If
+            transBlank = transDuration
+        End If
+        If transBlank > 0 Then
+            i = 0 : q = 0
+            transBlank -= 1
+            transSamples += 1
+        End If
+        ififo.Enqueue(i) : qfifo.Enqueue(q)
+        i = ififo.Dequeue : q = qfifo.Dequeue
+    End Sub
+#End Region
+
 End Class

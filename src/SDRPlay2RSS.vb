@@ -826,6 +826,97 @@ Public Class SDRPlay2RSS
         GainDownButton_Click(Nothing, Nothing)
     End Sub
 
+    Private Sub GainUpButton_Click(sender As Object, e As EventArgs) Handles GainUpButton.Click
+        changegain(1)
+    End Sub
+
+    Private Sub GainDownButton_Click(sender As Object, e As EventArgs) Handles GainDownButton.Click
+        changegain(-1)
+    End Sub
+
+    ''' <summary>
+    ''' A positive step in dB is more gain reduction, a negative one less. With a device open, gr
+    ''' reads back what the receiver took; with Link, the display follows the gain by the rule of
+    ''' RSSScaleBox_KeyPress.
+    ''' </summary>
+    Private Sub changegain(stepdb As Integer)
+        gr += stepdb
+        If device IsNot Nothing Then
+            device.GainReduction(lnasetting()) = gr
+            If GRLinkCheckBox.Checked AndAlso device.GainReduction = gr Then
+                device.RSSScale *= dB ^ stepdb
+                device.Offset /= dB ^ stepdb
+                RSSScaleBox.Text = sprintf("%5.3f", device.RSSScale)
+                OffsetLabel.Text = sprintf("%-5.3f", device.Offset)
+            End If
+            gr = device.GainReduction
+        End If
+        GainReductionBox.Text = sprintf("Gain reduction (%d)", gr)
+    End Sub
+
+    Private Function lnasetting() As lnaoptions
+        Return If(LNA_CB.Checked, lnaoptions.onsetting, lnaoptions.offsetting)
+    End Function
+
+    Private Sub IntegrateButton_Click(sender As Object, e As EventArgs) Handles IntegrateButton.Click
+        If streamingbusy Then
+            StatusText.Text = "Streaming in progress."
+        ElseIf integratebusy Then
+            devconfig.do_exit = True
+        Else
+            integratebusy = True
+            acquire(IntegrateButton, {DataSinkType.RSS, DataSinkType.SPS, DataSinkType.SID}(IntDataSinkBox.SelectedIndex), LogScaleMenuItem.Checked, WindowFunctionMenuItem.Checked, Integraterecordtime,
+                    Sub() device.integrate(devconfig, CDbl(IntTimeBox.Text), CDbl(RecordRangeBox.Text) * MHz, IntegrateDataPath, FilterTapsPath, obs))
+            integratebusy = False
+        End If
+    End Sub
+
+    Private Sub StreamingButton_Click(sender As Object, e As EventArgs) Handles StreamingButton.Click
+        If integratebusy Then
+            StatusText.Text = "Integration in progress."
+        ElseIf streamingbusy Then
+            devconfig.do_exit = True
+        Else
+            streamingbusy = True
+            acquire(StreamingButton, {DataSinkType.SPS, DataSinkType.File}(StrDataSinkBox.SelectedIndex), StreamLogScaleMenuItem.Checked, StreamWindowingMenuItem.Checked, Streamingrecordtime,
+                    Sub() device.stream(devconfig, CDbl(RecordRangeBox.Text) * MHz, StreamingDataPath, obs))
+            streamingbusy = False
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Opens the receiver from the controls, sets on it what the form holds and runs the
+    ''' acquisition with the button reading "Stop". An error shows in the status bar and goes to
+    ''' SDRPlay2RSS.log; afterwards the device is closed and do_exit cleared for the next run.
+    ''' </summary>
+    Private Sub acquire(button As Button, sink As DataSinkType, logscale As Boolean, window As Boolean, recordtime As Double, acquisition As Action)
+        Dim caption As String = button.Text
+        Try
+            device = New SDRPlay(CDbl(CenterFrequencyBox.Text) * MHz, CType(CInt(RFBandwidthBox.Text), mir_sdr_Bw_MHzT), CDbl(SampleRateBox.Text) * MHz,
+                                 2 ^ (FrameSizeBox1.SelectedIndex + 3), devconfig, SwitchedAntennaCheckBox.Checked, AddressOf statustextcallback)
+            device.GainReduction(lnasetting()) = gr
+            device.Offset = offset
+            device.RSSScale = CDbl(RSSScaleBox.Text)
+            device.LogScale = logscale
+            device.winflag = window
+            device.backgroundaveragecount = backgroundaveragecount
+            device.switchedpausesamples = swantpausesamples
+            device.retries = SIDRetriesBox.SelectedIndex
+            device.transThr = If(transCheckBox.Checked, SDRPlay.transThr2, SDRPlay.transOff)
+            device.datasink = sink
+            device.StreamingDuration = CLng(recordtime * device.SampleRate / device.N)
+            button.Text = "Stop"
+            acquisition()
+        Catch ex As Exception
+            StatusText.Text = ex.Message
+            My.Computer.FileSystem.WriteAllText("SDRPlay2RSS.log", Now.ToString("yyyy-MM-dd HH:mm:ss ") & ex.Message & vbCrLf, True)
+        Finally
+            device = Nothing
+            button.Text = caption
+            devconfig.do_exit = False
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Enable or disable the transient excision algorithm.
     ''' Enabling works immediately.

@@ -191,6 +191,10 @@ Partial Public Class SDRPlay
         SDRPLAY_RSPduo_ID = 3
         SDRPLAY_RSPdx_ID = 4
     End Enum
+    Public Const hwRSP1_ID As Byte = HWVersions.SDRPLAY_RSP1_ID
+    Public Const hwRSP2_ID As Byte = HWVersions.SDRPLAY_RSP2_ID
+    Public Const hwRSP1A_ID As Byte = HWVersions.SDRPLAY_RSP1A_ID
+    Public Const hwRSPduo_ID As Byte = HWVersions.SDRPLAY_RSPduo_ID
 
     ''' <summary>
     ''' Only DCCorrection and IQCorrection treat reset as a command. LNA passes it through as 2.

@@ -25,6 +25,7 @@ Public Class SpectralProcessing
         Public taps()() As Double
         Public fftwplan As IntPtr
         Public timelimit As Double
+        Public done As Threading.ManualResetEvent
     End Structure
 
     Public bytespersample As Integer = 4
@@ -114,6 +115,7 @@ Public Class SpectralProcessing
             ' Measure planning times trial transforms and overwrites buf4 and buf5, so the buffers
             ' must be planned before any data is put in them.
             fftwplan(i) = fftw.dft_1d(N, fftwhin(i).AddrOfPinnedObject, fftwhout(i).AddrOfPinnedObject, fftw_direction.Forward, fftw_flags.Measure)
+            info(i).done = New Threading.ManualResetEvent(True)
         Next
         win = New WindowFunctions(N, WindowFunctions.wfType.Blackman)
         'get the number of processor cores presumably supported by this computer
@@ -281,6 +283,7 @@ Public Class SpectralProcessing
         For j = 0 To lastframe
             buf6(j) *= nrm
         Next j
+        info.done.Set()
     End Sub
     Public Function run(ByVal data() As Byte, ByVal result() As Double) As Double()
         info(currentthread).buf1a = data
@@ -298,11 +301,13 @@ Public Class SpectralProcessing
 
         ' result is written by the worker. The caller must not reuse it until it comes back from
         ' run.
+        info(currentthread).done.Reset()
         Threading.ThreadPool.QueueUserWorkItem(AddressOf process, info(currentthread))
         currentthread = (currentthread + 1) Mod threadcount
+        info(currentthread).done.WaitOne()
         ' Returns the result array handed in threadcount calls earlier, hence Latency. It is
-        ' Nothing until every slot has been used once, and its contents are complete only if that
-        ' worker has finished.
+        ' Nothing until every slot has been used once. Its worker has finished by then, so the
+        ' contents are complete and the slot is free for the next call.
         Return info(currentthread).buf6
     End Function
     Public Function run(ByVal data() As Double, ByVal result() As Double) As Double()
@@ -316,8 +321,10 @@ Public Class SpectralProcessing
         info(currentthread).buf6 = result
         info(currentthread).fftwplan = fftwplan(currentthread)
         info(currentthread).timelimit = integrationtime * (Math.Min(corecount, threadcount) * 0.85 - 0.4)
+        info(currentthread).done.Reset()
         Threading.ThreadPool.QueueUserWorkItem(AddressOf process, info(currentthread))
         currentthread = (currentthread + 1) Mod threadcount
+        info(currentthread).done.WaitOne()
         Return info(currentthread).buf6
     End Function
 

@@ -108,10 +108,10 @@ Public Class SPSWriter
     Select Case c
       Case ColorRes.tenbit : bitmax = 1023 : bitmin = 0 : ext = ".sps"
       Case ColorRes.twelvebit : bitmax = 4095 : bitmin = 0 : ext = ".sps"
-      Case Sdrplay2rss.rss.ColorRes.twelvebitB : bitmax = 4095 : bitmin = 0 : ext = ".sps"
-      Case Sdrplay2rss.rss.ColorRes.fourteenbit : bitmax = 16383 : bitmin = 0 : ext = ".sps"
+      Case ColorRes.twelvebitB : bitmax = 4095 : bitmin = 0 : ext = ".sps"
+      Case ColorRes.fourteenbit : bitmax = 16383 : bitmin = 0 : ext = ".sps"
       ' Bipolar output uses the signed range and the .dat extension.
-      Case Sdrplay2rss.rss.ColorRes.bipolar : bitmax = 32767 : bitmin = -32768 : ext = ".dat"
+      Case ColorRes.bipolar : bitmax = 32767 : bitmin = -32768 : ext = ".dat"
     End Select
   End Sub
 
@@ -407,7 +407,7 @@ Public Class RSSServer : Inherits TcpListener
         ReDim daca(samplecount - 1)
         ' The FE FE trailer is written only when the buffers are sized. Later sends copy only the
         ' samples, so it stays in place.
-        Array.Copy(fefe, 0, aabyte, aabyte.Length - 2, 2)
+        Array.Copy(RSSBase.fefe, 0, aabyte, aabyte.Length - 2, 2)
         printf("RSS.RSSServer.spectrum - chan count %d; rcvrs x cc %d; byte len %d", ExportedChannelCount, samplecount, bytelen)
       End If
       If ReceiverCount = 2 Then
