@@ -207,10 +207,8 @@ Module Module1
                 s = s.Substring(p2 + ("</" + tag + ">").Length)
             End If
         Else
+            ' A missing tag gives "" and leaves s as it is, so the tags after it are still found.
             ans = ""
-            If discard Then
-                s = ""
-            End If
         End If
         ' Doubled backslashes are collapsed before "\n" becomes a line feed; "a\\b\n" gives "a\b"
         ' followed by LF.

@@ -909,7 +909,7 @@ Public Class SDRPlay2RSS
             acquisition()
         Catch ex As Exception
             StatusText.Text = ex.Message
-            My.Computer.FileSystem.WriteAllText("SDRPlay2RSS.log", Now.ToString("yyyy-MM-dd HH:mm:ss ") & ex.Message & vbCrLf, True)
+            My.Computer.FileSystem.WriteAllText("SDRPlay2RSS.log", Now.ToString("yyyy-MM-dd HH:mm:ss ") & ex.Message & vbCrLf, True, System.Text.Encoding.ASCII)
         Finally
             device = Nothing
             button.Text = caption

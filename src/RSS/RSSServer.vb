@@ -55,9 +55,9 @@ Public Class RSSBase
     If Not My.Computer.FileSystem.DirectoryExists(datafilename) Then My.Computer.FileSystem.CreateDirectory(datafilename)
     datafilename = My.Computer.FileSystem.CombinePath(datafilename, curtime.ToString("yyMMdd"))
     If Not My.Computer.FileSystem.DirectoryExists(datafilename) Then My.Computer.FileSystem.CreateDirectory(datafilename)
-    ' The path is path\yyMM\yyMMdd\yyMMddhhmmss plus ext, and each missing folder level is
+    ' The path is path\yyMM\yyMMdd\yyMMddHHmmss plus ext, and each missing folder level is
     ' created.
-    datafilename = My.Computer.FileSystem.CombinePath(datafilename, curtime.ToString("yyMMddhhmmss") & ext)
+    datafilename = My.Computer.FileSystem.CombinePath(datafilename, curtime.ToString("yyMMddHHmmss") & ext)
   End Function
 
   Public Shared Sub interleave(data() As Double, buffer() As Double)

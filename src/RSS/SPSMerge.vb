@@ -104,12 +104,15 @@ Public Class SPSMerge
             Dim endindex As Integer
             Dim tempdata() As Short
             Dim tempsum, k, i As Integer
+            ' Every row is averaged and cut on the width it had before the call.
+            Dim width As Integer = .naxis2
+            endindex = Math.Min(clip, width \ decimation)
             For j As Integer = 0 To .naxis1(0) - 1
 
 
                 If decimation > 1 Then
                     Dim tempspec() As Short = .data(j)
-                    For l As Integer = 0 To .naxis2 - decimation Step decimation
+                    For l As Integer = 0 To width - decimation Step decimation
                         tempsum = 0
                         For k = l To l + decimation - 1
                             tempsum += tempspec(k)
@@ -121,14 +124,12 @@ Public Class SPSMerge
                 End If
 
 
-                endindex = Math.Min(clip, .naxis2 \ decimation)
-
-                If endindex < .naxis2 Then
-                    .naxis2 = CShort(endindex)
-                    ReDim Preserve .data(j)(.naxis2 - 1)
+                If endindex < width Then
+                    ReDim Preserve .data(j)(endindex - 1)
                 End If
 
             Next
+            .naxis2 = CShort(Math.Min(endindex, width))
         End With
 
     End Sub
@@ -139,10 +140,11 @@ Public Class SPSMerge
             Dim tempsum, l, k, i As Integer
             ' Times scale linearly with spectrum index: 1000 spectra over 100 s cut at 500 end 50
             ' s after dateobs.
-            .dateend = .dateobs.Add(New TimeSpan(CLng((.dateend.Subtract(.dateobs)).Ticks * Math.Min(endindex, .naxis1(0)) / .naxis1(0))))
+            Dim span As TimeSpan = .dateend.Subtract(.dateobs)
+            .dateend = .dateobs.Add(New TimeSpan(CLng(span.Ticks * Math.Min(endindex, .naxis1(0)) / .naxis1(0))))
 
-            ' This uses the span already shortened above.
-            .dateobs = .dateobs.Add(New TimeSpan(CLng((.dateend.Subtract(.dateobs)).Ticks * startindex / .naxis1(0))))
+            ' Both times come from the original span.
+            .dateobs = .dateobs.Add(New TimeSpan(CLng(span.Ticks * startindex / .naxis1(0))))
 
 
             i = 0

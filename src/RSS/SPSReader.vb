@@ -33,8 +33,8 @@ Partial Public Class SPSReader
     Friend binReader As BinaryReader
 
     ''' <summary>
-    ''' Fixed binary fields are read in file order; the frequencies and naxis1 read here are
-    ''' replaced by the text block below.
+    ''' Fixed binary fields are read in file order; naxis1 read here is replaced by the text block
+    ''' below.
     ''' </summary>
     Public Sub New(ByVal filename As String)
         fid = New FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.Read)
@@ -42,10 +42,9 @@ Partial Public Class SPSReader
         binReader = New BinaryReader(fid)
         With binReader
             tempstring = .ReadChars(10)
-            Dim tfreqstart As Double = .ReadDouble
-            Dim tfreqend As Double = .ReadDouble
-            freqcent = 0.5 * (tfreqstart + tfreqend)
-            freqspan = tfreqend - tfreqstart
+            ' The start and end times, in days since 30 Dec 1899.
+            dateobs = DateTime.FromOADate(.ReadDouble)
+            dateend = DateTime.FromOADate(.ReadDouble)
             latitude = .ReadDouble
             longitude = .ReadDouble
 
@@ -76,11 +75,8 @@ Partial Public Class SPSReader
             freqcent = 0.5 * (tfreq1 + tfreq2)
             freqspan = tfreq2 - tfreq1
             naxis2 = CShort(CInt(parameters(3).Substring(5)))
-            If parameters(5).Length > 4 Then
-                receivercount = CInt(parameters(5).Substring(4))
-            Else
-                receivercount = 1
-            End If
+            ' RCVR is the receiver type; DUALSPECFILE tells two receivers from one.
+            receivercount = If(CBool(parameters(4).Substring(12)), 2, 1)
             ' Long arithmetic avoids overflow; at least one spectrum, at two bytes per value, must
             ' remain.
             If naxis2 < 0 OrElse receivercount < 0 OrElse 2L * receivercount * naxis2 > fid.Length - fid.Position Then
@@ -118,7 +114,8 @@ Partial Public Class SPSReader
                 ' order: a0 a1 b0 b1 becomes b1 b0 a1 a0.
                 Array.Reverse(tempdata)
                 Buffer.BlockCopy(tempdata, 0, tdata, 0, 2 * receivercount * naxis2)
-
+                ' Every row ends with FE FE.
+                binReader.ReadBytes(2)
 
 
                 currentspectrum += 1
