@@ -733,6 +733,8 @@ Public Class SDRPlay
                     status(sprintf("Integrating: %d spectra", count \ receivers))
                 Next
                 Application.DoEvents()
+                ' bgr turns background subtraction off for one integration time only: catch it here.
+                If Not cfg.backgroundsubtraction Then bgcount = 0
             Loop
         Finally
             If spec IsNot Nothing Then spec.close()
@@ -788,6 +790,7 @@ Public Class SDRPlay
                     obs.ds()
                     writer.export(obs.data, RSS.RSSBase.datafilename(datapath, starttime))
             End Select
+            status(sprintf("Streamed %d frames", taken))
         Finally
             If spec IsNot Nothing Then spec.close()
             transPrint()
