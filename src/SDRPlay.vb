@@ -656,7 +656,7 @@ Public Class SDRPlay
     Public Sub integrate(ByRef cfg As rspConfig, ByVal inttime As Double, ByVal span As Double, ByVal datapath As String, ByVal tapspath As String, ByVal obs As ObservatoryData)
         Dim receivers As Integer = If(SwitchedAntennas, 2, 1)
         Dim df As Double = SampleRate / N
-        Dim channels As Integer = Math.Min(N, Math.Max(1, CInt(span / df)))
+        Dim channels As Integer = recordchannels(span)
         Dim server As RSS.RSSServer = Nothing, writer As RSS.SPSWriter = Nothing, sidfile As SID = Nothing
         Dim data(3)() As Byte, results(3)() As Double, row(receivers * channels - 1), sidrow(channels - 1), background() As Double
         Dim M, slot, count, bgcount, written As Integer
@@ -665,8 +665,6 @@ Public Class SDRPlay
             spec = New SpectralProcessing(N, 4, inttime, k, 4, tapspath)
             spec.WindowFlag = winflag
             M = Math.Max(k, CInt(inttime * SampleRate / N))
-            recordindexstart = N \ 2 - channels \ 2
-            recordindexend = recordindexstart + channels - 1
             obs.ds()
             Select Case datasink
                 Case DataSinkType.RSS
@@ -770,15 +768,13 @@ Public Class SDRPlay
                     End Using
                 Case DataSinkType.SPS
                     Dim df As Double = SampleRate / N
-                    Dim channels As Integer = Math.Min(N, Math.Max(1, CInt(span / df)))
+                    Dim channels As Integer = recordchannels(span)
                     Dim writer As New RSS.SPSWriter(taken, channels, False, c)
                     Dim frame(framebytes - 1) As Byte, power(N - 1), row(channels - 1) As Double
                     writer.freqcent = frequency
                     writer.freqspan = channels * df
                     writer.dateobs = starttime
                     writer.dateend = Now
-                    recordindexstart = N \ 2 - channels \ 2
-                    recordindexend = recordindexstart + channels - 1
                     ' One slot: run hands back the result of this very call, once its worker is done.
                     spec = New SpectralProcessing(N, 1, N / SampleRate)
                     spec.WindowFlag = winflag
@@ -801,6 +797,16 @@ Public Class SDRPlay
     Private Sub status(ByVal s As String)
         If statuscallback IsNot Nothing Then statuscallback(s)
     End Sub
+
+    ''' <summary>
+    ''' The channels of SampleRate / N that span Hz cover, at least 1 and at most N, centred on the
+    ''' tuned frequency; sets recordindexstart and recordindexend to them.
+    ''' </summary>
+    Private Function recordchannels(ByVal span As Double) As Integer
+        recordchannels = Math.Min(N, Math.Max(1, CInt(span / (SampleRate / N))))
+        recordindexstart = N \ 2 - recordchannels \ 2
+        recordindexend = recordindexstart + recordchannels - 1
+    End Function
 
     ''' <summary>
     ''' Copies the record span of an FFT-ordered power spectrum into row from index start, shifted
