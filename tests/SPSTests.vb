@@ -74,7 +74,9 @@ Public Class SPSTests
         Dim back = readsps("t.sps", reader)
         Assert.Equal(start.AddSeconds(20), reader.dateobs, TimeSpan.FromMilliseconds(1))
         Assert.Equal(start.AddSeconds(50), reader.dateend, TimeSpan.FromMilliseconds(1))
+        Assert.Equal(301, reader.naxis1)
         Assert.Equal(200S, back(0)(0))
+        Assert.Equal(500S, back(300)(0))
     End Sub
 
     <Fact>

@@ -291,7 +291,8 @@ Public Class SPSWriter
     End Get
     Set(ByVal value As Integer)
       ' A changed channel count discards every row and allocates new ones. Otherwise only the row
-      ' count changes: existing rows are kept and new rows get the current width.
+      ' count changes: existing rows are kept and new rows get the current width. A linear writer
+      ' cut below its written count keeps only the rows that remain as written.
       If newnaxis2 > 0 AndAlso naxis2 <> newnaxis2 Then
         ReDim data(value - 1) : naxis2 = newnaxis2
         For i = 0 To value - 1
@@ -306,7 +307,7 @@ Public Class SPSWriter
           data(i) = d
         Next
       End If
-      naxis1var = value : If circular AndAlso currentspectrum >= naxis1 Then currentspectrum = 0
+      naxis1var = value : If currentspectrum >= naxis1 Then currentspectrum = If(circular, 0, naxis1)
     End Set
   End Property
 
