@@ -102,7 +102,7 @@ Module Module1
     ''' match.
     ''' </summary>
     Function removechars(ByRef s As String, ByRef ch As String) As String
-        Dim p As Short
+        Dim p As Integer
         p = s.IndexOf(ch)
         If p < 0 Then
             Return s
@@ -174,10 +174,10 @@ Module Module1
             b2 = b1
         Next
         FileClose(i1, i2)
-        ' The original is deleted before the rename, so between these two calls only cx.txt holds
+        ' The original is deleted before the move, so between these two calls only cx.txt holds
         ' the data.
         My.Computer.FileSystem.DeleteFile(filename)
-        My.Computer.FileSystem.RenameFile("cx.txt", filename)
+        My.Computer.FileSystem.MoveFile("cx.txt", filename)
     End Sub
 
     ''' <summary>
@@ -210,9 +210,9 @@ Module Module1
             ' A missing tag gives "" and leaves s as it is, so the tags after it are still found.
             ans = ""
         End If
-        ' Doubled backslashes are collapsed before "\n" becomes a line feed; "a\\b\n" gives "a\b"
-        ' followed by LF.
-        ans = ans.Replace("\\", "\").Replace("\n", Microsoft.VisualBasic.ControlChars.Lf)
+        ' One pass: "\\" gives a backslash and "\n" a line feed, so "a\\b\n" gives "a\b" followed by
+        ' LF and "a\\n" gives "a\n".
+        ans = System.Text.RegularExpressions.Regex.Replace(ans, "\\([\\n])", Function(m) If(m.Groups(1).Value = "n", Microsoft.VisualBasic.ControlChars.Lf, "\"))
         Return ans
     End Function
 
@@ -258,7 +258,9 @@ Module Module1
                 a = t.Substring(0, t.IndexOf(before))
                 t = t.Substring(t.IndexOf(before) + before.Length)
             Else
-                Throw New System.ApplicationException("StringBounded -- end string was not found in the page after the start string: " & before)
+                ' A missing end string, like a missing start string, returns "" and leaves s
+                ' untouched.
+                Return ""
             End If
         Else
             ' With before empty, discard leaves s holding the text after the start string rather
@@ -281,7 +283,7 @@ Module Module1
     Function StringTemplate(ByVal temp As String, ByVal ParamArray i() As Integer) As String
         Dim s() As String
         Dim f() As String
-        s = temp.Split(New String() {"%1"""}, System.StringSplitOptions.RemoveEmptyEntries)
+        s = temp.Split(New String() {"%1"""}, System.StringSplitOptions.None)
         f = s(1).Split(CChar(""""))
         Return s(0) + i(0).ToString(f(0)) + f(1).Split(New Char() {CChar("?")})(0)
     End Function
@@ -481,11 +483,11 @@ Module Module1
                     zeroflag = True
                 End If
                 If Not ls = "" Then
-                    ' Floor drops the precision part, so "6.2" gives width 6. A "+" flag then
-                    ' reduces the width by one to leave room for the sign.
+                    ' Floor drops the precision part, so "6.2" gives width 6. With zero padding, a
+                    ' "+" flag reduces the padded width by one to leave room for the sign.
                     lengthwanted = Floor(CDbl(ls))
                 End If
-                If plusflag Then
+                If plusflag AndAlso zeroflag Then
                     lengthwanted -= 1
                 End If
                 If ls.Contains(".") Then
@@ -538,7 +540,9 @@ Module Module1
                 ssstring = ssstring.PadLeft(lengthwanted, CChar("0"))
             End If
             ssstring = prepend & ssstring
-            If digits > 0 Then
+            ' d, i and f formatted only the magnitude above, so they get their sign with or without
+            ' flags.
+            If digits > 0 OrElse "dif".Contains(formatchar) Then
                 ' String values never get a sign.
                 If Not values(i - 1).GetType.Name = "String" Then
                     If values(i - 1) < 0 Then
@@ -554,8 +558,8 @@ Module Module1
 
             If Not zeroflag Then
                 If minusflag Then
-                    ' ("%+6.2f", 3.14159) reaches this point as "+3.14" with width 5 and stays
-                    ' "+3.14".
+                    ' ("%+6.2f", 3.14159) reaches this point as "+3.14" with width 6 and becomes
+                    ' " +3.14".
                     ssstring = ssstring.PadLeft(lengthwanted)
                 Else
                     ssstring = ssstring.PadRight(lengthwanted)

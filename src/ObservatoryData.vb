@@ -151,12 +151,13 @@ Public Class ObservatoryData
 
                 EmailTextBox.Text = data.email
 
-                ' Span and background share this Try with the transmitter indices, so a missing
-                ' tag or a bad index skips them too, and selections added before the failure stay.
+                ' Span and background share this Try with the transmitter indices, so a bad index
+                ' skips them too, and selections added before the failure stay. A missing tag, as
+                ' saved with no transmitter selected, selects none.
                 Try
                     SIDTransmittersListBox.SelectedIndices.Clear()
                     Dim strgcounter As String = XMLTag(dt, "sidtransmitters")
-                    Dim iarray() As String = strgcounter.Split(",")
+                    Dim iarray() As String = strgcounter.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
                     For Each strg In iarray
                         SIDTransmittersListBox.SelectedIndices.Add(CInt(strg))
                     Next
@@ -320,8 +321,10 @@ Public Class ObservatoryData
             np = My.Computer.FileSystem.CombinePath(path, np)
         End If
         ' Every close writes the current state to ObservatoryLast.obs in path, or in the working
-        ' directory when path is empty.
+        ' directory when path is empty; Save still writes the file last loaded or saved by the user.
+        Dim userfile As String = filelast
         saveconfig(np)
+        filelast = userfile
     End Sub
     Private Sub ObservatoryData_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.VisibleChanged
         If Not Me.Visible Then

@@ -148,7 +148,6 @@ Public Class SDRPlay
         Next
 
         SwitchedAntennas = sa
-        Me.Antenna = devconfig.antennaSelect
 
         Dim version As Single
         Dim z As mir_sdr_ErrT
@@ -196,12 +195,11 @@ Public Class SDRPlay
         Debug.Print(hwver)
 
         ' These setters act on the probe session and branch on hwver, so they must stay after the
-        ' version read. bcastNotchFilter is written twice, and the RSP1A value, written last, is
-        ' the one kept.
+        ' version read. On an RSP2 either notch option turns its notch on.
+        Me.Antenna = devconfig.antennaSelect
         Me.BiasT = devconfig.biasT
-        bcastNotchFilter = devconfig.rsp2notchEnable
         dabNotchFilter = devconfig.rsp1adabnotchEnable
-        bcastNotchFilter = devconfig.rsp1abroadcastnotchEnable
+        bcastNotchFilter = devconfig.rsp1abroadcastnotchEnable OrElse (hwver = hwRSP2_ID AndAlso devconfig.rsp2notchEnable)
 
         ' The session must be closed before Init can run again at the new rate.
         If mir_sdr_Uninit() <> mir_sdr_ErrT.mir_sdr_Success Then
@@ -438,8 +436,9 @@ Public Class SDRPlay
     End Enum
 
     ''' <summary>
-    ''' The setter updates gr and lnasetting only on success. A failure is printed and swallowed,
-    ''' leaving gr at its old value. Passing currentsetting never changes lnasetting.
+    ''' The setter updates gr and lnasetting, and sends the LNA state through LNA, only on success.
+    ''' A failure is printed and swallowed, leaving gr at its old value. Passing currentsetting never
+    ''' changes lnasetting.
     ''' </summary>
     Public Property GainReduction(Optional ByVal lna As lnaoptions = lnaoptions.currentsetting) As Integer
         Set(ByVal value As Integer)
@@ -480,6 +479,7 @@ Public Class SDRPlay
             Else
                 Debug.Print("SDRPlay.GainReduction - before " & gr.ToString & " set " & value.ToString & " actual" & actual.ToString)
                 gr = value
+                Me.LNA = lnaval
                 Select Case lna
                     Case lnaoptions.offsetting, lnaoptions.onsetting
                         lnasetting = lna

@@ -226,14 +226,14 @@ Public Class SDRPlay2RSS
                 Try
                     WindowFunctionMenuItem.Checked = XMLTag(s, "windowfunction", False)
                 Catch
-                    LogScaleMenuItem.Checked = False
+                    WindowFunctionMenuItem.Checked = False
                 End Try
                 StreamWindowingMenuItem.Checked = WindowFunctionMenuItem.Checked
 
                 Try
                     GRLinkCheckBox.Checked = XMLTag(s, "GRLink", False)
                 Catch
-                    LogScaleMenuItem.Checked = False
+                    GRLinkCheckBox.Checked = False
                 End Try
 
                 Try
@@ -476,7 +476,7 @@ Public Class SDRPlay2RSS
         Dim savreco As String = InputBox("StreamingRecordTime", "Streaming", Streamingrecordtime.ToString())
         If savreco <> "" Then
             Streamingrecordtime = CType(savreco, Single)
-            StreamingRecordTimeToolStripMenuItem.Text = sprintf("Streaming record time %d s", Streamingrecordtime)
+            StreamingRecordTimeToolStripMenuItem.Text = sprintf("Streaming record time %4.2f s", Streamingrecordtime)
             If device IsNot Nothing Then
                 ' The duration is counted in frames of N samples. Example: 10 s × 12e6 / 256 =
                 ' 468750.
@@ -506,7 +506,7 @@ Public Class SDRPlay2RSS
         Dim savreco As String = InputBox("IntegrateRecordTime", "Integrate", Integraterecordtime.ToString())
         If savreco <> "" Then
             Integraterecordtime = CType(savreco, Single)
-            IntegrateRecordTimeToolStripMenuItem.Text = sprintf("Integrate record time %d s", Integraterecordtime)
+            IntegrateRecordTimeToolStripMenuItem.Text = sprintf("Integrate record time %4.2f s", Integraterecordtime)
             If device IsNot Nothing Then
                 ' This writes the same StreamingDuration as the streaming record time. Whichever
                 ' of the two was edited last applies to an open device.

@@ -167,8 +167,8 @@ Partial Public Class SDRPlay
 
 
     ''' <summary>
-    ''' rsp2notchEnable and rsp1abroadcastnotchEnable both feed bcastNotchFilter, and the RSP1A one
-    ''' is applied last. biasT is also applied on RSP1A and RSPduo.
+    ''' rsp2notchEnable and rsp1abroadcastnotchEnable both feed bcastNotchFilter; rsp2notchEnable
+    ''' only on an RSP2. biasT is also applied on RSP1A and RSPduo.
     ''' </summary>
     Public Structure rspConfig
         Public biasT As Boolean                        'RSPII option

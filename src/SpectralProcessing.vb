@@ -135,7 +135,7 @@ Public Class SpectralProcessing
         ' The file must have at least 4N lines beyond 17 header lines. Only k*N values after the
         ' "Numerator:" line are read.
         If lines.Length - 17 < 4 * N Then
-            Throw New ArgumentException(sprintf("%s.process - incorrect number %d of taps found in the filter file %s; %d expected.", Me.GetType.Name, lines.Length - 17, 4 * N))
+            Throw New ArgumentException(sprintf("%s.process - incorrect number %d of taps found in the filter file %s; %d expected.", Me.GetType.Name, lines.Length - 17, filename, 4 * N))
         End If
         'copy the taps into a k-tap filter
         ReDim filterarray(k - 1)
@@ -150,14 +150,14 @@ Public Class SpectralProcessing
             For ii As Integer = 0 To N - 1
                 j += 1
                 filter(ii) = CDbl(lines(j))
-                If Math.Abs(filter(ii)) > m Then m = filter(ii)
+                If Math.Abs(filter(ii)) > m Then m = Math.Abs(filter(ii))
             Next
         Next
         'Normalize the filter response
         For i = 0 To k - 1
             filter = filterarray(i)
             For ii As Integer = 0 To N - 1
-                ' Scales every tap by 1.5/m, so a tap equal to m becomes 1.5.
+                ' Scales every tap by 1.5/m, so the largest tap in magnitude becomes 1.5 or -1.5.
                 filter(ii) /= (m / 1.5)
             Next
         Next
@@ -235,9 +235,9 @@ Public Class SpectralProcessing
                     buf3(j) = buf2(j)
                 Next j
             Else
-                ' 2N doubles of 8 bytes each.
+                ' 2N doubles of 8 bytes each, after the k-1 preloaded frames.
                 Dim framebytes As Integer = 16 * N
-                System.Buffer.BlockCopy(info.buf1b, i * framebytes, buf3, 0, framebytes)
+                System.Buffer.BlockCopy(info.buf1b, (i + k - 1) * framebytes, buf3, 0, framebytes)
             End If
 
             If k > 1 Then
@@ -263,7 +263,7 @@ Public Class SpectralProcessing
             ' The next input overwrites what is now the oldest frame.
             bufpos = (bufpos + 1) Mod k
 
-            fftwf.execute(CType(info.fftwplan, System.IntPtr))
+            fftw.execute(CType(info.fftwplan, System.IntPtr))
             For j = 0 To lastframe
                 ndx0 = 2 * j
                 re = buf5(ndx0)

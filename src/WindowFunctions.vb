@@ -26,7 +26,7 @@ Public Class WindowFunctions
             Case WindowFunctions.wfType.Hanning
                 w = {0.5, 0.5}
             Case WindowFunctions.wfType.Hamming
-                w = {0.54, -0.46}
+                w = {0.54, 0.46}
             Case WindowFunctions.wfType.Blackman
                 w = {0.4265907136715391, 0.4965606190885641, 0.07684866723989682}
             Case WindowFunctions.wfType.Nuttall
@@ -36,13 +36,15 @@ Public Class WindowFunctions
             Case WindowFunctions.wfType.BlackmanHarris
                 w = {0.35875, 0.48829, 0.14128, 0.01168}
             Case WindowFunctions.wfType.FlatTop
+                w = {0.21557895, 0.41663158, 0.277263158, 0.083578947, 0.006947368}
         End Select
         ReDim wd(0 To N - 1)
         ReDim ws(0 To N - 1)
         For j As Integer = 0 To N - 1
             Dim t1 As Double = 0
             For k As Integer = 0 To w.Length - 1
-                ' Centred on N \ 2: for Hanning with N = 8, j = 4 gives 1.8165 and j = 0 gives 0.
+                ' Centred on N \ 2, so every coefficient above is positive: for Hanning with N = 8,
+                ' j = 4 gives 1.8165 and j = 0 gives 0.
                 t1 += 1.8165 * w(k) * Cos(2 * PI * k * (j - N \ 2) / N)
             Next
             wd(j) = t1

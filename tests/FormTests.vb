@@ -50,6 +50,36 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Sub ObservatoryWithoutTransmittersKeepsSpanAndBackground()
+        newform()
+        Dim obs As New ObservatoryData(Nothing, "ObservatoryLast.obs")
+        obs.SIDTransmittersListBox.SelectedIndices.Clear()
+        obs.SIDSpanBox.Text = "0.7"
+        obs.SIDBGBox.Text = "40-41"
+        obs.saveconfig("none.obs")
+
+        Dim loaded As New ObservatoryData(Nothing, "none.obs")
+        Assert.Empty(loaded.SIDTransmittersListBox.SelectedIndices)
+        Assert.Equal("0.7", loaded.SIDSpanBox.Text)
+        Assert.Equal("40-41", loaded.SIDBGBox.Text)
+    End Sub
+
+    <Fact>
+    Sub ObservatorySaveAfterCloseWritesTheLoadedFile()
+        newform()
+        File.Copy("ObservatoryLast.obs", "mine.obs")
+        Dim obs As New ObservatoryData(Nothing, "ObservatoryLast.obs")
+        obs.loadconfig("mine.obs")
+        obs.Show()
+        obs.Close()
+        Assert.False(obs.Visible)
+        obs.ObserverBox.Text = "Grace"
+        obs.SaveToolStripMenuItem.PerformClick()
+        Assert.Equal("Grace", New ObservatoryData(Nothing, "mine.obs").data.observer)
+        Assert.Equal("Ada", New ObservatoryData(Nothing, "ObservatoryLast.obs").data.observer)
+    End Sub
+
+    <Fact>
     Sub GainButtonsSetTheReceiversGainReduction()
         Dim form = newform()
         form.GainUpButton.PerformClick()
@@ -77,5 +107,26 @@ Public Class FormTests
         Assert.Equal("Gain reduction (59)", form.GainReductionBox.Text)
         Assert.Equal(1.2589254117941673 ^ 18, device.RSSScale, 6)
         SDRPlay.mir_sdr_Uninit()
+    End Sub
+
+    <Fact>
+    Sub RSP2OptionsReachTheReceiver()
+        Environment.SetEnvironmentVariable("MIR_SDR_HWVER", "2")
+        Try
+            Dim cfg As New SDRPlay.rspConfig With {.antennaSelect = SDRPlay.mir_sdr_RSPII_AntennaSelectT.mir_sdr_RSPII_ANTENNA_B, .rsp2notchEnable = True}
+            Dim device As New SDRPlay(27000000.0, SDRPlay.mir_sdr_Bw_MHzT.mir_sdr_BW_1_536, 2000000.0, 256, cfg)
+            Assert.True(device.bcastNotchFilter)
+
+            ' Antenna B gives half of A's amplitude, 2000 at 40 dB gain reduction.
+            Dim xi(device.samplesperpacket - 1), xq(device.samplesperpacket - 1) As Short, first As UInteger, g, r, f As Integer
+            Assert.Equal(SDRPlay.mir_sdr_ErrT.mir_sdr_Success, SDRPlay.mir_sdr_ReadPacket(xi, xq, first, g, r, f))
+            Assert.InRange(Enumerable.Range(1, 1000).Average(Function(i) Math.Sqrt(CDbl(xi(i)) ^ 2 + CDbl(xq(i)) ^ 2)), 900, 1100)
+
+            device.GainReduction(SDRPlay.lnaoptions.onsetting) = 45
+            Assert.Equal(SDRPlay.EnableDisable.enable, device.LNA)
+        Finally
+            Environment.SetEnvironmentVariable("MIR_SDR_HWVER", Nothing)
+            SDRPlay.mir_sdr_Uninit()
+        End Try
     End Sub
 End Class

@@ -83,5 +83,50 @@ Public Class SPSTests
     Sub FileNamesUseThe24HourClock()
         newform()
         Assert.EndsWith("260301130500.sps", RSS.RSSBase.datafilename("data", start))
+        Dim writer As New RSS.SPSWriter(1, 2, False)
+        Assert.Equal(start.ToUniversalTime().ToString("yyyyMMddTHHmmss") & ".sps", writer.standardfilename(start))
+    End Sub
+
+    <Fact>
+    Sub BackgroundSubtractionClampsToTheShortRange()
+        newform()
+        write("a.sps", {New Short() {-1000, 5}, New Short() {32000, 7}}, 1)
+        Dim merge As New RSS.SPSMerge("a.sps")
+        merge.subtractbackground({0, 0, 0})
+        merge.export(New ObservatoryData.observatory With {.observer = "", .f = "", .location = ""}, "s.sps")
+        Dim reader As RSS.SPSReader = Nothing
+        Assert.Equal({New Short() {0, 0}, New Short() {32767, 2}}, readsps("s.sps", reader))
+    End Sub
+
+    <Fact>
+    Sub HeaderNamesKeepTheirWidths()
+        newform()
+        Dim writer As New RSS.SPSWriter(1, 2, False)
+        writer.spectrum = New Short() {3, 4}
+        writer.export(New ObservatoryData.observatory, "empty.sps")
+        Dim reader As RSS.SPSReader = Nothing
+        Assert.Equal({New Short() {3, 4}}, readsps("empty.sps", reader))
+        Assert.Equal("", reader.observatory)
+
+        writer = New RSS.SPSWriter(1, 2, False)
+        writer.spectrum = New Short() {5, 6}
+        writer.export(New ObservatoryData.observatory With {.observer = "Ada", .f = "An observatory on a hill", .location = "Here"}, "long.sps")
+        Assert.Equal({New Short() {5, 6}}, readsps("long.sps", reader))
+        Assert.Equal("An observatory on a", reader.observatory)
+        Assert.Equal("Here", reader.location)
+    End Sub
+
+    <Fact>
+    Sub WriterExportsAgainAfterItsChannelCountGrows()
+        newform()
+        Dim obs As New ObservatoryData.observatory With {.observer = "", .f = "", .location = ""}
+        Dim writer As New RSS.SPSWriter(1, 2, False)
+        writer.spectrum = New Short() {1, 2}
+        writer.export(obs, "two.sps")
+        writer.naxis1(4) = 2
+        writer.spectrum = New Short() {1, 2, 3, 4}
+        writer.export(obs, "four.sps")
+        Dim reader As RSS.SPSReader = Nothing
+        Assert.Equal({New Short() {0, 0, 0, 0}, New Short() {1, 2, 3, 4}}, readsps("four.sps", reader))
     End Sub
 End Class

@@ -125,7 +125,7 @@ Public Class SPSWriter
     Return Date.UtcNow.ToString(FileFormat) & ext
   End Function
   Public Function standardfilename(t As Date, Optional path As String = Nothing)
-    Dim x As Date = Date.FromFileTimeUtc(t.Ticks), fn = x.ToString(FileFormat) & ext
+    Dim x As Date = t.ToUniversalTime(), fn = x.ToString(FileFormat) & ext
     If Not String.IsNullOrEmpty(path) Then fn = My.Computer.FileSystem.CombinePath(path, fn)
     Return fn
   End Function
@@ -153,9 +153,10 @@ Public Class SPSWriter
     binWriter.Write(0.0R)
     binWriter.Write(timezone)
     binWriter.Write("0000000000".ToCharArray())
-    binWriter.Write(author.PadRight(20).ToCharArray())
-    binWriter.Write(observatory.PadRight(20).ToCharArray())
-    binWriter.Write(location.PadRight(40).ToCharArray())
+    ' Fixed widths: a missing name is blank and a longer one is cut.
+    binWriter.Write(Left(author, 20).PadRight(20).ToCharArray())
+    binWriter.Write(Left(observatory, 20).PadRight(20).ToCharArray())
+    binWriter.Write(Left(location, 40).PadRight(40).ToCharArray())
     binWriter.Write(naxis2)
     Dim lines(4) As String
     lines(0) = sprintf("*[[*SWEEPS%d", naxis1)
@@ -189,8 +190,7 @@ Public Class SPSWriter
   End Sub
 
   Public Sub WriteData()
-    ' A Static local in an instance method lives per instance and is sized on the first call only.
-    Static g(2 * receivercount * naxis2 - 1) As Byte
+    Dim g(2 * receivercount * naxis2 - 1) As Byte
     If Not circular AndAlso currentspectrum < data.Length Then naxis1 = currentspectrum
     Dim bytelen As Integer = 2 * receivercount * naxis2
     For i = currentspectrum To currentspectrum + naxis1 - 1
@@ -213,9 +213,12 @@ Public Class SPSWriter
 
   Public Sub export(obs As ObservatoryData.observatory, Optional filename As String = Nothing, Optional path As String = Nothing)
     OpenFile(filename, path)
-    WriteHeader(obs)
-    WriteData()
-    close()
+    Try
+      WriteHeader(obs)
+      WriteData()
+    Finally
+      close()
+    End Try
   End Sub
 
 
@@ -363,7 +366,7 @@ Public Class RSSServer : Inherits TcpListener
   Public Sub BASHandler(u As IAsyncResult)
     Dim listener As TcpListener = CType(u.AsyncState, TcpListener)
     clientSocket = listener.EndAcceptSocket(u)
-    clientSocket.Blocking = False
+    clientSocket.Blocking = True
     printf("Client connected completed")
     clientConnected.Set()
     Dim intro As Byte() = IntroByte()
@@ -494,19 +497,15 @@ Public Class RSSServer : Inherits TcpListener
 
   ReadOnly Property ReceiverCount As Integer
     Get
-      ' Only four types set a count. Every other type returns the Integer default.
+      ' Each type takes the count of the first type after it that names one. Any other type
+      ' returns the Integer default.
       Select Case rectype
-        Case ReceiverType.DPS
-        Case ReceiverType.FSX10bit
-        Case ReceiverType.FSX12bit
-        Case ReceiverType.FSX12bitSwitching : ReceiverCount = 2
-        Case ReceiverType.FSX200
-        Case ReceiverType.ICOMTuneMode
-        Case ReceiverType.RadioComPort
-        Case ReceiverType.RTLDongle : ReceiverCount = 1
-        Case ReceiverType.RTLWideSpectrum
-        Case ReceiverType.SDR14
-        Case ReceiverType.SingleReceiver : ReceiverCount = 1
+        Case ReceiverType.DPS, ReceiverType.FSX10bit, ReceiverType.FSX12bit,
+             ReceiverType.FSX12bitSwitching : ReceiverCount = 2
+        Case ReceiverType.FSX200, ReceiverType.ICOMTuneMode, ReceiverType.RadioComPort,
+             ReceiverType.RTLDongle : ReceiverCount = 1
+        Case ReceiverType.RTLWideSpectrum, ReceiverType.SDR14,
+             ReceiverType.SingleReceiver : ReceiverCount = 1
         Case ReceiverType.DualReceiver : ReceiverCount = 2
       End Select
     End Get

@@ -32,13 +32,17 @@ Public Class SPSMerge
                     writer.naxis1(0) += .naxis1
                 End If
 
-                While Not writer.isfull
-                    writer.spectrum = reader.spectrum(Nothing)
-                End While
-                reader.close()
+                Try
+                    While Not writer.isfull
+                        writer.spectrum = reader.spectrum(Nothing)
+                    End While
+                Finally
+                    reader.close()
+                End Try
             End With
         Next
-
+        ' A cancelled dialog gives no file and nothing to merge.
+        If writer Is Nothing Then Exit Sub
 
         ' dateobs comes from the first file, everything else from the last.
         With writer
@@ -89,7 +93,7 @@ Public Class SPSMerge
                 For j As Integer = 0 To .naxis2 - 1
                     ' Integer arithmetic then clamping keeps the result in Short range: 32000
                     ' minus -1000 gives 32767.
-                    tempspec(j) = CShort(Math.Max(Short.MinValue, Math.Min(CInt(tempspec(j) - tempsub(j)), Short.MaxValue)))
+                    tempspec(j) = CShort(Math.Max(Short.MinValue, Math.Min(CInt(tempspec(j)) - tempsub(j), Short.MaxValue)))
                 Next
             Next
         End With

@@ -40,53 +40,59 @@ Partial Public Class SPSReader
         fid = New FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.Read)
         Dim tempstring As String
         binReader = New BinaryReader(fid)
-        With binReader
-            tempstring = .ReadChars(10)
-            ' The start and end times, in days since 30 Dec 1899.
-            dateobs = DateTime.FromOADate(.ReadDouble)
-            dateend = DateTime.FromOADate(.ReadDouble)
-            latitude = .ReadDouble
-            longitude = .ReadDouble
+        ' A header that does not read closes the file before the error goes to the caller.
+        Try
+            With binReader
+                tempstring = .ReadChars(10)
+                ' The start and end times, in days since 30 Dec 1899.
+                dateobs = DateTime.FromOADate(.ReadDouble)
+                dateend = DateTime.FromOADate(.ReadDouble)
+                latitude = .ReadDouble
+                longitude = .ReadDouble
 
-            Dim televation As Double = .ReadDouble
-            Dim tmeters As Double = .ReadDouble
-            timezone = .ReadInt16
-            Dim callsign As String = .ReadChars(10)
-            author = New String(.ReadChars(20)).Trim
-            observatory = New String(.ReadChars(20)).Trim
-            location = New String(.ReadChars(40)).Trim
-            naxis1 = .ReadInt16
-            Dim fitsLength As Integer = .ReadInt32
-            ' The length is checked against the bytes left, so a damaged value cannot make
-            ' ReadBytes run past the end.
-            If fitsLength < 0 OrElse fitsLength > fid.Length - fid.Position Then
-                Throw New InvalidDataException(Me.GetType.Name & " - header length out of range.")
-            End If
-            Dim FITS As String = System.Text.Encoding.ASCII.GetString(.ReadBytes(fitsLength))
-            FITS = FITS.Substring(4, FITS.Length - 9)
-            ' Fields split on character 255 or on '?'; each parse below skips a fixed prefix.
-            Dim parameters() As String = FITS.Split(Chr(255), "?"c)
-            If parameters.Length < 7 Then
-                Throw New InvalidDataException(Me.GetType.Name & " - incomplete header.")
-            End If
-            naxis1 = CInt(parameters(0).Substring(6))
-            Dim tfreq1 As Double = CDbl(parameters(1).Substring(4))
-            Dim tfreq2 As Double = CDbl(parameters(2).Substring(3))
-            freqcent = 0.5 * (tfreq1 + tfreq2)
-            freqspan = tfreq2 - tfreq1
-            naxis2 = CShort(CInt(parameters(3).Substring(5)))
-            ' RCVR is the receiver type; DUALSPECFILE tells two receivers from one.
-            receivercount = If(CBool(parameters(4).Substring(12)), 2, 1)
-            ' Long arithmetic avoids overflow; at least one spectrum, at two bytes per value, must
-            ' remain.
-            If naxis2 < 0 OrElse receivercount < 0 OrElse 2L * receivercount * naxis2 > fid.Length - fid.Position Then
-                Throw New InvalidDataException(Me.GetType.Name & " - spectrum size out of range.")
-            End If
+                Dim televation As Double = .ReadDouble
+                Dim tmeters As Double = .ReadDouble
+                timezone = .ReadInt16
+                Dim callsign As String = .ReadChars(10)
+                author = New String(.ReadChars(20)).Trim
+                observatory = New String(.ReadChars(20)).Trim
+                location = New String(.ReadChars(40)).Trim
+                naxis1 = .ReadInt16
+                Dim fitsLength As Integer = .ReadInt32
+                ' The length is checked against the bytes left, so a damaged value cannot make
+                ' ReadBytes run past the end.
+                If fitsLength < 0 OrElse fitsLength > fid.Length - fid.Position Then
+                    Throw New InvalidDataException(Me.GetType.Name & " - header length out of range.")
+                End If
+                Dim FITS As String = System.Text.Encoding.ASCII.GetString(.ReadBytes(fitsLength))
+                FITS = FITS.Substring(4, FITS.Length - 9)
+                ' Fields split on character 255 or on '?'; each parse below skips a fixed prefix.
+                Dim parameters() As String = FITS.Split(Chr(255), "?"c)
+                If parameters.Length < 7 Then
+                    Throw New InvalidDataException(Me.GetType.Name & " - incomplete header.")
+                End If
+                naxis1 = CInt(parameters(0).Substring(6))
+                Dim tfreq1 As Double = CDbl(parameters(1).Substring(4))
+                Dim tfreq2 As Double = CDbl(parameters(2).Substring(3))
+                freqcent = 0.5 * (tfreq1 + tfreq2)
+                freqspan = tfreq2 - tfreq1
+                naxis2 = CShort(CInt(parameters(3).Substring(5)))
+                ' RCVR is the receiver type; DUALSPECFILE tells two receivers from one.
+                receivercount = If(CBool(parameters(4).Substring(12)), 2, 1)
+                ' Long arithmetic avoids overflow; at least one spectrum, at two bytes per value, must
+                ' remain.
+                If naxis2 < 0 OrElse receivercount < 0 OrElse 2L * receivercount * naxis2 > fid.Length - fid.Position Then
+                    Throw New InvalidDataException(Me.GetType.Name & " - spectrum size out of range.")
+                End If
 
-            c = CType(CInt(parameters(6).Substring(8)), ColorRes)
+                c = CType(CInt(parameters(6).Substring(8)), ColorRes)
 
 
-        End With
+            End With
+        Catch
+            fid.Close()
+            Throw
+        End Try
     End Sub
 
     ''' <summary>

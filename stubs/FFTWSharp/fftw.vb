@@ -1,5 +1,5 @@
 ' Stand-in for the FFTWSharp wrapper, which NuGet does not serve: only the members that
-' SpectralProcessing calls, handed on to Debian's FFTW (libfftw3.so.3 and libfftw3f.so.3).
+' SpectralProcessing calls, handed on to Debian's FFTW (libfftw3.so.3).
 Imports System.Runtime.InteropServices
 
 Namespace FFTWSharp
@@ -17,15 +17,12 @@ Namespace FFTWSharp
         Public Shared Function dft_1d(n As Integer, input As IntPtr, output As IntPtr, direction As fftw_direction, flags As fftw_flags) As IntPtr
         End Function
 
+        <DllImport("libfftw3.so.3", EntryPoint:="fftw_execute")>
+        Public Shared Sub execute(plan As IntPtr)
+        End Sub
+
         <DllImport("libfftw3.so.3", EntryPoint:="fftw_destroy_plan")>
         Public Shared Sub destroy_plan(plan As IntPtr)
-        End Sub
-    End Class
-
-    ''' <summary>Single-precision FFTW. Its execute runs any plan through the plan's own solver.</summary>
-    Public Class fftwf
-        <DllImport("libfftw3f.so.3", EntryPoint:="fftwf_execute")>
-        Public Shared Sub execute(plan As IntPtr)
         End Sub
     End Class
 End Namespace

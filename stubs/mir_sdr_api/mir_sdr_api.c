@@ -123,7 +123,13 @@ int mir_sdr_SetParam(int id, int value)
     return Success;
 }
 
-int mir_sdr_RSPII_AntennaControl(int select) { LOG("RSPII_AntennaControl %d", select); antenna = select; return Success; }
+int mir_sdr_RSPII_AntennaControl(int select)
+{
+    LOG("RSPII_AntennaControl %d", select);
+    if (!initialised) return NotInitialised;
+    antenna = select;
+    return Success;
+}
 
 /* Options that the stand-in keeps and answers 0 to. */
 #define OPTION(name, type) \
