@@ -497,8 +497,8 @@ Public Class RSSServer : Inherits TcpListener
 
   ReadOnly Property ReceiverCount As Integer
     Get
-      ' Each type takes the count of the first type after it that names one. Any other type
-      ' returns the Integer default.
+      ' A type listed without a count shares the count of the group it is listed with. Any other
+      ' type returns the Integer default.
       Select Case rectype
         Case ReceiverType.DPS, ReceiverType.FSX10bit, ReceiverType.FSX12bit,
              ReceiverType.FSX12bitSwitching : ReceiverCount = 2
