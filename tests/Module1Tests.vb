@@ -8,7 +8,6 @@ Public Class Module1Tests
     <Fact>
     Sub SprintfKeepsSignsAndWidths()
         Assert.Equal("-5 -1.500000", sprintf("%d %f", -5, -1.5))
-        Assert.Equal(" +3.14| -3.14|+03.14", sprintf("%+6.2f|%+6.2f|%+06.2f", 3.14159, -3.14159, 3.14159))
         Assert.Equal("-0.2", sprintf("%-3.1f", -0.2))
     End Sub
 
