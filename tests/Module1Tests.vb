@@ -6,7 +6,7 @@ Imports SDRPlay2RSS
 ''' </summary>
 Public Class Module1Tests
     <Fact>
-    Sub SprintfKeepsSignsAndWidths()
+    Sub SprintfKeepsSigns()
         Assert.Equal("-5 -1.500000", sprintf("%d %f", -5, -1.5))
         Assert.Equal("-0.2", sprintf("%-3.1f", -0.2))
     End Sub
