@@ -1,6 +1,6 @@
 Imports System.IO
 Imports System.Threading
-Imports SDRPlay2RSS.sdrplay
+Imports SDRPlay2RSS.SDRPlay
 
 
 Public Class SDRPlay2RSS
@@ -37,8 +37,8 @@ Public Class SDRPlay2RSS
         obs.ObservatoryData_FormClosing(Nothing, Nothing)
     End Sub
 
-    Private Sub SDRPlayTest_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim x, i As Integer
+    Private Sub SDRPlay2RSS_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        Dim x As Integer
         Dim argstring As String
         ' Index 7 is "8000"; selecting it sets RecordRangeBox to 8.000 through
         ' SelectedIndexChanged.
@@ -57,7 +57,7 @@ Public Class SDRPlay2RSS
         devconfig.rsp1abroadcastnotchEnable = False
         devconfig.rsp1adabnotchEnable = False
         devconfig.rsp2notchEnable = False
-        devconfig.antennaSelect = sdrplay.mir_sdr_RSPII_AntennaSelectT.mir_sdr_RSPII_ANTENNA_A
+        devconfig.antennaSelect = SDRPlay.mir_sdr_RSPII_AntennaSelectT.mir_sdr_RSPII_ANTENNA_A
 
         ' Allowed delimiters are " -", "," and ";"
         argstring = System.Environment.CommandLine
@@ -389,7 +389,7 @@ Public Class SDRPlay2RSS
     ''' The file is written to the current directory at close time. Load reads the same name from
     ''' the current directory at start, unless a run argument is given.
     ''' </summary>
-    Private Sub SDRPlayTest_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
+    Private Sub SDRPlay2RSS_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
         ' Save last configuration.
         saveconfig(My.Computer.FileSystem.CombinePath(My.Computer.FileSystem.CurrentDirectory, "ReceiverLast.config"))
     End Sub
@@ -457,12 +457,12 @@ Public Class SDRPlay2RSS
     End Sub
 
     Private Sub BackgroundCountMenuItem_Click(sender As Object, e As EventArgs) Handles BackgroundCountMenuItem.Click
-        Dim savreco As String = InputBox("Background average count", "Integrate", backgroundaveragecount.ToString())
-        If savreco <> "" Then
+        Dim reply As String = InputBox("Background average count", "Integrate", backgroundaveragecount.ToString())
+        If reply <> "" Then
             ' Assigning a Single to the Integer rounds to even: "2.5" gives 2 and "3.5" gives 4.
             ' An empty reply, which Cancel also returns, changes nothing. Non-numeric text throws
             ' InvalidCastException.
-            backgroundaveragecount = CType(savreco, Single)
+            backgroundaveragecount = CType(reply, Single)
             BackgroundCountMenuItem.Text = sprintf("Background average %d", backgroundaveragecount)
             If device IsNot Nothing Then
                 device.backgroundaveragecount = backgroundaveragecount
@@ -473,9 +473,9 @@ Public Class SDRPlay2RSS
     End Sub
 
     Private Sub StreamingRecordTimeToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles StreamingRecordTimeToolStripMenuItem.Click
-        Dim savreco As String = InputBox("StreamingRecordTime", "Streaming", Streamingrecordtime.ToString())
-        If savreco <> "" Then
-            Streamingrecordtime = CType(savreco, Single)
+        Dim reply As String = InputBox("StreamingRecordTime", "Streaming", Streamingrecordtime.ToString())
+        If reply <> "" Then
+            Streamingrecordtime = CType(reply, Single)
             StreamingRecordTimeToolStripMenuItem.Text = sprintf("Streaming record time %4.2f s", Streamingrecordtime)
             If device IsNot Nothing Then
                 ' The duration is counted in frames of N samples. Example: 10 s × 12e6 / 256 =
@@ -503,9 +503,9 @@ Public Class SDRPlay2RSS
     End Sub
 
     Private Sub IntegrateRecordTimeToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles IntegrateRecordTimeToolStripMenuItem.Click
-        Dim savreco As String = InputBox("IntegrateRecordTime", "Integrate", Integraterecordtime.ToString())
-        If savreco <> "" Then
-            Integraterecordtime = CType(savreco, Single)
+        Dim reply As String = InputBox("IntegrateRecordTime", "Integrate", Integraterecordtime.ToString())
+        If reply <> "" Then
+            Integraterecordtime = CType(reply, Single)
             IntegrateRecordTimeToolStripMenuItem.Text = sprintf("Integrate record time %4.2f s", Integraterecordtime)
             If device IsNot Nothing Then
                 ' This writes the same StreamingDuration as the streaming record time. Whichever
@@ -553,7 +553,6 @@ Public Class SDRPlay2RSS
         text += vbCrLf + ai.Description
         text += vbCrLf + sprintf("Mirics API version %4.2f", mirVersion())
         MsgBox(text, MsgBoxStyle.OkOnly, Me.GetType().Name)
-        ai = Nothing
     End Sub
 
     ''' <summary>
@@ -583,7 +582,7 @@ Public Class SDRPlay2RSS
         RecordRangeBox.Text = sprintf("%5.3f", rfs)
     End Sub
 
-    Private Sub IntegrateDataPathMenuItem_Click_1(sender As Object, e As EventArgs) Handles IntegrateDataPathMenuItem.Click
+    Private Sub IntegrateDataPathMenuItem_Click(sender As Object, e As EventArgs) Handles IntegrateDataPathMenuItem.Click
         Dim s As New System.Windows.Forms.FolderBrowserDialog
         s.SelectedPath = IntegrateDataPath
         s.Description = "Path for integrate data"
@@ -665,7 +664,7 @@ Public Class SDRPlay2RSS
         ' This can be called from other threads. Invoke marshals the call to the UI thread and
         ' blocks until the label is set.
         If Me.InvokeRequired Then
-            Me.Invoke(New changecontroltextdelegate(AddressOf statustextcallback), CType(s, Object))
+            Me.Invoke(New changecontroltextdelegate(AddressOf statustextcallback), s)
         Else
             StatusText.Text = s
         End If
@@ -680,25 +679,25 @@ Public Class SDRPlay2RSS
     End Sub
 
     ''' <summary>
-    ''' This is a two-phase toggle driven by the static flag. The first call turns background
+    ''' A two-phase toggle driven by the static flag paused. The first call turns background
     ''' subtraction off and arms a single shot after the integration time. The timer callback runs
     ''' on a thread-pool thread; it restores the menu setting and disarms the timer. A second click
     ''' before the timer fires takes the restore branch at once.
     ''' </summary>
     Public Sub bgtimerhandler(x As Object)
-        Static flag As Boolean = False
+        Static paused As Boolean = False
 
-        If flag Then
+        If paused Then
             'Set the ON period, after which it will be off for a while
             devconfig.backgroundsubtraction = BackgroundSubtractionToolStripMenuItem.Checked
             bgtimer.Change(-1, -1)
-            flag = Not flag
+            paused = Not paused
         Else
             devconfig.backgroundsubtraction = False
             ' A period of -1 makes the timer fire once. Example: IntTimeBox 0.15 gives a 150 ms
             ' due time. Non-numeric text throws InvalidCastException to the caller.
             bgtimer.Change(CInt(1000 * CType(IntTimeBox.Text, Double)), -1)
-            flag = Not flag
+            paused = Not paused
         End If
     End Sub
 
@@ -739,16 +738,12 @@ Public Class SDRPlay2RSS
     Private Sub BiasTCheckBox_Click(sender As Object, e As EventArgs) Handles BiasTCheckBox.Click
         devconfig.biasT = BiasTCheckBox.Checked
         If device IsNot Nothing Then
-            If devconfig.biasT Then
-                device.BiasT = True
-            Else
-                device.BiasT = False
-            End If
+            device.BiasT = devconfig.biasT
         End If
     End Sub
 
     Private Sub AntennaASelect_Click(sender As Object, e As EventArgs) Handles AntennaASelect.Click
-        devconfig.antennaSelect = sdrplay.mir_sdr_RSPII_AntennaSelectT.mir_sdr_RSPII_ANTENNA_A
+        devconfig.antennaSelect = SDRPlay.mir_sdr_RSPII_AntennaSelectT.mir_sdr_RSPII_ANTENNA_A
         If device IsNot Nothing Then
 
             device.Antenna = devconfig.antennaSelect
@@ -757,7 +752,7 @@ Public Class SDRPlay2RSS
     End Sub
 
     Private Sub AntennaBSelect_Click(sender As Object, e As EventArgs) Handles AntennaBSelect.Click
-        devconfig.antennaSelect = sdrplay.mir_sdr_RSPII_AntennaSelectT.mir_sdr_RSPII_ANTENNA_B
+        devconfig.antennaSelect = SDRPlay.mir_sdr_RSPII_AntennaSelectT.mir_sdr_RSPII_ANTENNA_B
         If device IsNot Nothing Then
 
             device.Antenna = devconfig.antennaSelect
@@ -766,7 +761,7 @@ Public Class SDRPlay2RSS
     End Sub
 
     Private Sub AntennaHiZSelect_Click(sender As Object, e As EventArgs) Handles AntennaHiZSelect.Click
-        devconfig.antennaSelect = sdrplay.mir_sdr_RSPII_AntennaSelectT.mir_sdr_RSPII_HiZ
+        devconfig.antennaSelect = SDRPlay.mir_sdr_RSPII_AntennaSelectT.mir_sdr_RSPII_HiZ
         If device IsNot Nothing Then
             device.Antenna = devconfig.antennaSelect
         End If
@@ -781,7 +776,7 @@ Public Class SDRPlay2RSS
             SwitchedAntennaCheckBox.Checked = Not SwitchedAntennaCheckBox.Checked
         Else
             ' Switched mode disables manual antenna choice.
-            Dim v As Boolean = Not CType(SwitchedAntennaCheckBox.Checked, Boolean)
+            Dim v As Boolean = Not SwitchedAntennaCheckBox.Checked
             AntennaASelect.Enabled = v
             AntennaBSelect.Enabled = v
             AntennaHiZSelect.Enabled = v
@@ -791,9 +786,9 @@ Public Class SDRPlay2RSS
     Private Sub SwAntPauseTextBox_Click(sender As Object, e As EventArgs) Handles SwAntPauseTextBox.Click
         ' The pause is shown in thousands, so the default 150000 appears as 150. The reply is
         ' rounded to an Integer before scaling, so "1.5" becomes 2000 samples.
-        Dim savreco As String = InputBox("Switched antenna pause in samples (x1000)", "Integrate", (swantpausesamples \ 1000).ToString())
-        If savreco <> "" Then
-            swantpausesamples = CType(savreco, Integer) * 1000
+        Dim reply As String = InputBox("Switched antenna pause in samples (x1000)", "Integrate", (swantpausesamples \ 1000).ToString())
+        If reply <> "" Then
+            swantpausesamples = CType(reply, Integer) * 1000
             SwAntPauseTextBox.Text = sprintf("Switched pause %s k", swantpausesamples \ 1000)
             If device IsNot Nothing Then
                 device.switchedpausesamples = swantpausesamples
