@@ -94,7 +94,7 @@ Public Class SDRPlay
     Private windowflag As Boolean
     Public backgroundaveragecount As Integer = 10
     Public StreamingDuration As Int64 = 40000
-    Private Const c As RSS.ColorRes = RSS.ColorRes.fourteenbit
+    Private Const wordsize As RSS.ColorRes = RSS.ColorRes.fourteenbit
     Public frequency As Double
     Public rfBW As mir_sdr_Bw_MHzT
     Public SampleRate As Double
@@ -117,8 +117,6 @@ Public Class SDRPlay
     Public switchedpausesamples As Integer = 150000
     Public retries As Integer = 1
 
-    Const rsp1aver As Byte = 255
-
     ''' <summary>
     ''' Shared fields are set before any instance exists, so this starts at transThr2 (6144).
     ''' </summary>
@@ -138,7 +136,7 @@ Public Class SDRPlay
     ''' requested rate. Throws ArgumentException when the device cannot be opened, the rate is
     ''' outside the model's range, or bw exceeds the rate.
     ''' </summary>
-    Public Sub New(ByVal frequencyin As Double, ByVal bw As mir_sdr_Bw_MHzT, ByVal samplerateval As Double, ByVal framesize As Integer, ByRef devconfig As rspConfig, Optional ByVal sa As Boolean = False, Optional ByVal scb As changecontroltextdelegate = Nothing)
+    Public Sub New(ByVal frequencyin As Double, ByVal bw As mir_sdr_Bw_MHzT, ByVal samplerateval As Double, ByVal framesize As Integer, ByRef devconfig As rspConfig, Optional ByVal switched As Boolean = False, Optional ByVal callback As changecontroltextdelegate = Nothing)
 
         ' Loops 0 To transPre inclusive, so with transPre 128 each queue starts with 129 zero
         ' samples of history.
@@ -147,7 +145,7 @@ Public Class SDRPlay
             qfifo.Enqueue(0)
         Next
 
-        SwitchedAntennas = sa
+        SwitchedAntennas = switched
 
         Dim version As Single
         Dim z As mir_sdr_ErrT
@@ -159,7 +157,7 @@ Public Class SDRPlay
         frequency = frequencyin
         rfBW = bw
         SampleRate = samplerateval
-        statuscallback = scb
+        statuscallback = callback
 
         ' Closes any session left open so the probe Init is not refused. A failure here is only
         ' printed.
@@ -229,7 +227,7 @@ Public Class SDRPlay
             Case hwRSP2_ID
                 minsr = 2000000
                 maxsr = 10660000
-            Case hwRSP1A_ID, rsp1aver, hwRSPduo_ID
+            Case hwRSP1A_ID, hwRSPduo_ID
                 minsr = 2000000
                 maxsr = 10000000
         End Select
@@ -668,11 +666,11 @@ Public Class SDRPlay
             obs.ds()
             Select Case datasink
                 Case DataSinkType.RSS
-                    server = New RSS.RSSServer(8888, channels, df, frequency, 0, If(SwitchedAntennas, RSS.ReceiverType.DualReceiver, RSS.ReceiverType.SingleReceiver), c)
+                    server = New RSS.RSSServer(8888, channels, df, frequency, 0, If(SwitchedAntennas, RSS.ReceiverType.DualReceiver, RSS.ReceiverType.SingleReceiver), wordsize)
                     status("Waiting for RSS client on port 8888")
                     server.WaitForConnection(cfg.do_exit)
                 Case DataSinkType.SPS
-                    writer = New RSS.SPSWriter(Math.Max(1, CInt(StreamingDuration \ M)), channels, True, c, receivers)
+                    writer = New RSS.SPSWriter(Math.Max(1, CInt(StreamingDuration \ M)), channels, True, wordsize, receivers)
                     writer.freqcent = frequency
                     writer.freqspan = channels * df
                 Case DataSinkType.SID
@@ -769,7 +767,7 @@ Public Class SDRPlay
                 Case DataSinkType.SPS
                     Dim df As Double = SampleRate / N
                     Dim channels As Integer = recordchannels(span)
-                    Dim writer As New RSS.SPSWriter(taken, channels, False, c)
+                    Dim writer As New RSS.SPSWriter(taken, channels, False, wordsize)
                     Dim frame(framebytes - 1) As Byte, power(N - 1), row(channels - 1) As Double
                     writer.freqcent = frequency
                     writer.freqspan = channels * df

@@ -9,7 +9,7 @@ Partial Public Class SDRPlay
         SID
     End Enum
     ''' <summary>
-    ''' Type of statuscallback, which the constructor's scb argument supplies.
+    ''' Type of statuscallback, which the constructor's callback argument supplies.
     ''' </summary>
     Public Delegate Sub changecontroltextdelegate(ByVal text As String)
 

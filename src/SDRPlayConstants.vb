@@ -156,7 +156,7 @@ Partial Public Class SDRPlay
         Public devAvail As Byte
     End Structure
 
-    Public Delegate Sub elog(ByVal a As String, ByVal b As String, ByVal c As Boolean, ByVal d As System.Text.Encoding)
+    Public Delegate Sub elog(ByVal file As String, ByVal text As String, ByVal append As Boolean, ByVal encoding As System.Text.Encoding)
 
     Public Enum mir_sdr_JavaReqT
         mir_sdr_GetFd
@@ -183,9 +183,6 @@ Partial Public Class SDRPlay
 
     Public Enum HWVersions
         SDRPLAY_RSP1_ID = 1
-        ''' <summary>
-        ''' 255 matches rsp1aver, which the sample-rate check accepts alongside the RSP1A id.
-        ''' </summary>
         SDRPLAY_RSP1A_ID = 255
         SDRPLAY_RSP2_ID = 2
         SDRPLAY_RSPduo_ID = 3

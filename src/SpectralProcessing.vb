@@ -164,7 +164,7 @@ Public Class SpectralProcessing
         Return filterarray
     End Function
 
-    Public Delegate Sub elog(ByVal a As String, ByVal b As String, ByVal c As Boolean, ByVal d As Text.Encoding)
+    Public Delegate Sub elog(ByVal file As String, ByVal text As String, ByVal append As Boolean, ByVal encoding As Text.Encoding)
 
     ''' <summary>
     ''' Runs on a pool thread. It sums |X|^2 over all frames in the block into buf6, then averages.
