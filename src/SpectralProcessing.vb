@@ -15,13 +15,13 @@ Public Class SpectralProcessing
     ''' </summary>
     Public Structure frameinfo
         Public corecount As Integer
-        Public buf1a() As Byte
-        Public buf1b() As Double
-        Public buf2() As Short
-        Public buf3()() As Double
-        Public buf4() As Double
-        Public buf5() As Double
-        Public buf6() As Double
+        Public bytedata() As Byte
+        Public doubledata() As Double
+        Public shortframe() As Short
+        Public history()() As Double
+        Public fftin() As Double
+        Public fftout() As Double
+        Public power() As Double
         Public taps()() As Double
         Public fftwplan As IntPtr
         Public timelimit As Double
@@ -39,10 +39,10 @@ Public Class SpectralProcessing
     Public filterpath As String = ""
     Private integrationtime As Double
 
-    Private buf2()() As Short
-    Private buf3()()() As Double
-    Private buf4()() As Double
-    Private buf5()() As Double
+    Private shortframe()() As Short
+    Private history()()() As Double
+    Private fftin()() As Double
+    Private fftout()() As Double
     Private taps()()() As Double
     Private fftwhin() As System.Runtime.InteropServices.GCHandle
     Private fftwhout() As System.Runtime.InteropServices.GCHandle
@@ -77,13 +77,13 @@ Public Class SpectralProcessing
             If Not tapspath Is Nothing Then tapsfile = My.Computer.FileSystem.CombinePath(tapspath, tapsfile)
             filtertaps = LoadFilterTaps(tapsfile, k, N)
         End If
-        ReDim buf2(threadcount - 1)
-        ReDim buf3(threadcount - 1)
+        ReDim shortframe(threadcount - 1)
+        ReDim history(threadcount - 1)
         For i = 0 To threadcount - 1
-            ReDim buf3(i)(k - 1)
+            ReDim history(i)(k - 1)
         Next
-        ReDim buf4(threadcount - 1)
-        ReDim buf5(threadcount - 1)
+        ReDim fftin(threadcount - 1)
+        ReDim fftout(threadcount - 1)
         ReDim taps(threadcount - 1)
         For i = 0 To threadcount - 1
             ReDim taps(i)(k - 1)
@@ -95,12 +95,12 @@ Public Class SpectralProcessing
         ' Frames hold N complex values as interleaved re, im pairs, so every buffer is 2N doubles.
         framesize = N * 2
         For i = 0 To threadcount - 1
-            ReDim buf2(i)(framesize - 1)
+            ReDim shortframe(i)(framesize - 1)
             For j = 0 To k - 1
-                ReDim buf3(i)(j)(framesize - 1)
+                ReDim history(i)(j)(framesize - 1)
             Next
-            ReDim buf4(i)(framesize - 1)
-            ReDim buf5(i)(framesize - 1)
+            ReDim fftin(i)(framesize - 1)
+            ReDim fftout(i)(framesize - 1)
             If k > 1 Then
                 For l = 0 To k - 1
                     ' Each slot gets its own copy of the taps.
@@ -108,12 +108,12 @@ Public Class SpectralProcessing
                     Array.Copy(filtertaps(l), Me.taps(i)(l), N)
                 Next
             End If
-            ' The plan stores the raw addresses of buf4 and buf5, so these arrays stay pinned and
+            ' The plan stores the raw addresses of fftin and fftout, so these arrays stay pinned and
             ' must never be replaced or reallocated while the plan exists.
-            fftwhin(i) = Runtime.InteropServices.GCHandle.Alloc(buf4(i), Runtime.InteropServices.GCHandleType.Pinned)
-            fftwhout(i) = Runtime.InteropServices.GCHandle.Alloc(buf5(i), Runtime.InteropServices.GCHandleType.Pinned)
-            ' Measure planning times trial transforms and overwrites buf4 and buf5, so the buffers
-            ' must be planned before any data is put in them.
+            fftwhin(i) = Runtime.InteropServices.GCHandle.Alloc(fftin(i), Runtime.InteropServices.GCHandleType.Pinned)
+            fftwhout(i) = Runtime.InteropServices.GCHandle.Alloc(fftout(i), Runtime.InteropServices.GCHandleType.Pinned)
+            ' Measure planning times trial transforms and overwrites fftin and fftout, so the
+            ' buffers must be planned before any data is put in them.
             fftwplan(i) = fftw.dft_1d(N, fftwhin(i).AddrOfPinnedObject, fftwhout(i).AddrOfPinnedObject, fftw_direction.Forward, fftw_flags.Measure)
             info(i).done = New Threading.ManualResetEvent(True)
         Next
@@ -167,17 +167,17 @@ Public Class SpectralProcessing
     Public Delegate Sub elog(ByVal file As String, ByVal text As String, ByVal append As Boolean, ByVal encoding As Text.Encoding)
 
     ''' <summary>
-    ''' Runs on a pool thread. It sums |X|^2 over all frames in the block into buf6, then averages.
+    ''' Runs on a pool thread. It sums |X|^2 over all frames in the block into power, then averages.
     ''' </summary>
     Private Sub process(ByVal info As Object)
         Dim ndx, ndx0, last, i, j, l, m, lastsample As Integer
-        Dim buf2() As Short
-        Dim buf3() As Double
-        Dim buf4(), buf5() As Double
-        Dim buf6() As Double
+        Dim shortframe() As Short
+        Dim newframe() As Double
+        Dim fftin(), fftout() As Double
+        Dim power() As Double
         Dim frame(), filter() As Double
         Dim start As Date = Now
-        Dim rootn, re, im, nrm As Double
+        Dim rootn, re, im, tap, nrm As Double
 
         Dim lastframe, framesize, bufsize, n0, bufpos As Integer
         Dim rawdata() As Byte
@@ -189,32 +189,32 @@ Public Class SpectralProcessing
         bufpos = 0
         n0 = bytespersample * N
 
-        buf2 = CType(info.buf2, Short())
-        buf4 = CType(info.buf4, Double())
-        buf5 = CType(info.buf5, Double())
-        buf6 = CType(info.buf6, Double())
+        shortframe = CType(info.shortframe, Short())
+        fftin = CType(info.fftin, Double())
+        fftout = CType(info.fftout, Double())
+        power = CType(info.power, Double())
 
-        ' Clears buf6 because the power is added with +=.
-        Array.Clear(buf6, 0, buf6.Length)
+        ' Clears power because each frame's power is added with +=.
+        Array.Clear(power, 0, power.Length)
 
-        If info.buf1a IsNot Nothing Then
-            rawdata = CType(info.buf1a, Byte())
+        If info.bytedata IsNot Nothing Then
+            rawdata = CType(info.bytedata, Byte())
             ' Counts whole frames of N samples. A trailing partial frame is ignored.
             last = rawdata.Length \ (bytespersample * N)
             ' Preloads k-1 frames so the first filtered output already has k frames of history.
             For ndx = 0 To k - 2
-                System.Buffer.BlockCopy(rawdata, bufpos * n0, info.buf2, 0, n0)
-                buf3 = CType(info.buf3(bufpos), Double())
+                System.Buffer.BlockCopy(rawdata, bufpos * n0, info.shortframe, 0, n0)
+                newframe = CType(info.history(bufpos), Double())
                 For j = 0 To framesize - 1
-                    buf3(j) = buf2(j)
+                    newframe(j) = shortframe(j)
                 Next
                 bufpos += 1
             Next
         Else
-            transdata = CType(info.buf1b, Double())
+            transdata = CType(info.doubledata, Double())
             last = transdata.Length \ (framesize)
             For ndx = 0 To k - 2
-                Array.Copy(transdata, bufpos * framesize, info.buf3(bufpos), 0, framesize)
+                Array.Copy(transdata, bufpos * framesize, info.history(bufpos), 0, framesize)
                 bufpos += 1
             Next
         End If
@@ -224,40 +224,40 @@ Public Class SpectralProcessing
         For i = 0 To last - k
             'assemble the next frame of up-to-4N data and filter it down to a single frame of N complex values
             If k > 1 Then
-                buf3 = CType(info.buf3(bufpos), Double())
+                newframe = CType(info.history(bufpos), Double())
             Else
-                buf3 = buf4
+                newframe = fftin
             End If
-            If info.buf1a IsNot Nothing Then
-                System.Buffer.BlockCopy(info.buf1a, ndx, buf2, 0, n0)
+            If info.bytedata IsNot Nothing Then
+                System.Buffer.BlockCopy(info.bytedata, ndx, shortframe, 0, n0)
                 ndx += n0
                 For j = 0 To bufsize
-                    buf3(j) = buf2(j)
+                    newframe(j) = shortframe(j)
                 Next j
             Else
                 ' 2N doubles of 8 bytes each, after the k-1 preloaded frames.
                 Dim framebytes As Integer = 16 * N
-                System.Buffer.BlockCopy(info.buf1b, (i + k - 1) * framebytes, buf3, 0, framebytes)
+                System.Buffer.BlockCopy(info.doubledata, (i + k - 1) * framebytes, newframe, 0, framebytes)
             End If
 
             If k > 1 Then
-                Array.Clear(buf4, 0, framesize)
+                Array.Clear(fftin, 0, framesize)
                 For l = 0 To k - 1
                     ' Visits the ring from oldest to newest frame. With k = 4 and bufpos = 2 the
                     ' order is 3, 0, 1, 2, so tap set 0 always weights the oldest frame.
                     ndx0 = (bufpos + l + 1) Mod k
                     j = 0
-                    frame = CType(info.buf3(ndx0), Double())
+                    frame = CType(info.history(ndx0), Double())
                     filter = CType(info.taps(l), Double())
                     ' One tap weights both the real and the imaginary part of a sample.
                     For m = 0 To lastframe
-                        re = filter(m)
-                        buf4(j) += re * frame(j) : j += 1
-                        buf4(j) += re * frame(j) : j += 1
+                        tap = filter(m)
+                        fftin(j) += tap * frame(j) : j += 1
+                        fftin(j) += tap * frame(j) : j += 1
                     Next m
                 Next l
             ElseIf WindowFlag Then
-                win.mult2(buf3)
+                win.mult2(newframe)
             End If
 
             ' The next input overwrites what is now the oldest frame.
@@ -266,9 +266,9 @@ Public Class SpectralProcessing
             fftw.execute(CType(info.fftwplan, System.IntPtr))
             For j = 0 To lastframe
                 ndx0 = 2 * j
-                re = buf5(ndx0)
-                im = buf5(ndx0 + 1)
-                buf6(j) += re * re + im * im
+                re = fftout(ndx0)
+                im = fftout(ndx0 + 1)
+                power(j) += re * re + im * im
             Next j
             ' Checks the clock only every pollinterval frames. Past timelimit it stops early, and
             ' normalisation uses just the frames done.
@@ -281,19 +281,19 @@ Public Class SpectralProcessing
         ' 1/25600.
         nrm = 1.0 / (lastsample * N)
         For j = 0 To lastframe
-            buf6(j) *= nrm
+            power(j) *= nrm
         Next j
         info.done.Set()
     End Sub
     Public Function run(ByVal data() As Byte, ByVal result() As Double) As Double()
-        info(currentthread).buf1a = data
-        info(currentthread).buf1b = Nothing
-        info(currentthread).buf2 = buf2(currentthread)
-        info(currentthread).buf3 = buf3(currentthread)
+        info(currentthread).bytedata = data
+        info(currentthread).doubledata = Nothing
+        info(currentthread).shortframe = shortframe(currentthread)
+        info(currentthread).history = history(currentthread)
         If k > 1 Then info(currentthread).taps = taps(currentthread) Else info(currentthread).taps = Nothing
-        info(currentthread).buf4 = buf4(currentthread)
-        info(currentthread).buf5 = buf5(currentthread)
-        info(currentthread).buf6 = result
+        info(currentthread).fftin = fftin(currentthread)
+        info(currentthread).fftout = fftout(currentthread)
+        info(currentthread).power = result
         info(currentthread).fftwplan = fftwplan(currentthread)
         ' For example, integrationtime 1 s with 4 cores and 4 threads gives 1 * (3.4 - 0.4) = 3.0
         ' s. With one core it gives 0.45 s.
@@ -308,24 +308,24 @@ Public Class SpectralProcessing
         ' Returns the result array handed in threadcount calls earlier, hence Latency. It is
         ' Nothing until every slot has been used once. Its worker has finished by then, so the
         ' contents are complete and the slot is free for the next call.
-        Return info(currentthread).buf6
+        Return info(currentthread).power
     End Function
     Public Function run(ByVal data() As Double, ByVal result() As Double) As Double()
-        info(currentthread).buf1a = Nothing
-        info(currentthread).buf1b = data
-        info(currentthread).buf2 = Nothing
-        info(currentthread).buf3 = buf3(currentthread)
+        info(currentthread).bytedata = Nothing
+        info(currentthread).doubledata = data
+        info(currentthread).shortframe = Nothing
+        info(currentthread).history = history(currentthread)
         If k > 1 Then info(currentthread).taps = taps(currentthread) Else info(currentthread).taps = Nothing
-        info(currentthread).buf4 = buf4(currentthread)
-        info(currentthread).buf5 = buf5(currentthread)
-        info(currentthread).buf6 = result
+        info(currentthread).fftin = fftin(currentthread)
+        info(currentthread).fftout = fftout(currentthread)
+        info(currentthread).power = result
         info(currentthread).fftwplan = fftwplan(currentthread)
         info(currentthread).timelimit = integrationtime * (Math.Min(corecount, threadcount) * 0.85 - 0.4)
         info(currentthread).done.Reset()
         Threading.ThreadPool.QueueUserWorkItem(AddressOf process, info(currentthread))
         currentthread = (currentthread + 1) Mod threadcount
         info(currentthread).done.WaitOne()
-        Return info(currentthread).buf6
+        Return info(currentthread).power
     End Function
 
     Public Sub finalize()
