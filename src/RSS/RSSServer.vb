@@ -131,7 +131,7 @@ Public Class SPSWriter
   End Function
 
   Public Sub WriteHeader(obs As ObservatoryData.observatory)
-    If Not IsNothing(obs) AndAlso Not IsNothing(obs) Then
+    If Not IsNothing(obs) Then
       observatory = obs.f
       observer = obs.observer
       author = obs.observer
@@ -168,15 +168,15 @@ Public Class SPSWriter
     ReDim Preserve lines(lines.Length)
     lines(lines.Length - 1) = sprintf("RCVR%d", 7)
     ReDim Preserve lines(lines.Length)
-    lines(lines.Length - 1) = $"ADCRES16383"
+    lines(lines.Length - 1) = "ADCRES16383"
     ReDim Preserve lines(lines.Length)
-    lines(lines.Length - 1) = $"COLORFILEN0CALL-Rainbow.txt"
+    lines(lines.Length - 1) = "COLORFILEN0CALL-Rainbow.txt"
     ReDim Preserve lines(lines.Length)
-    lines(lines.Length - 1) = $"COLOROFFSET0 0"
+    lines(lines.Length - 1) = "COLOROFFSET0 0"
     ReDim Preserve lines(lines.Length)
-    lines(lines.Length - 1) = $"COLORGAIN0 1"
+    lines(lines.Length - 1) = "COLORGAIN0 1"
     ReDim Preserve lines(lines.Length)
-    lines(lines.Length - 1) = $"*]]*"
+    lines(lines.Length - 1) = "*]]*"
     Dim len As Integer = lines(0).Length
     For i = 1 To lines.Length - 1 : len += lines(i).Length + 1 : Next
     ' The length counts every line plus one separator byte before each line after the first,
@@ -370,7 +370,7 @@ Public Class RSSServer : Inherits TcpListener
     printf("Client connected completed")
     clientConnected.Set()
     Dim intro As Byte() = IntroByte()
-    clientSocket.Send(IntroByte)
+    clientSocket.Send(intro)
   End Sub
   Public Function IntroString() As String
     ' Announces the centre, span and offset rounded to integers, the channel count and the top
@@ -381,63 +381,60 @@ Public Class RSSServer : Inherits TcpListener
     Return System.Text.Encoding.ASCII.GetBytes(IntroString)
   End Function
   Public Sub DataHandler(data() As Int16, Optional bigendian As Boolean = False)
-    Static data8() As Byte
+    Static rowbytes() As Byte
     Dim samplecount As Integer = ExportedChannelCount * ReceiverCount, bytelen As Integer = 2 * samplecount + 2
-    If data8 Is Nothing OrElse data8.Length <> bytelen Then ReDim data8(bytelen - 1)
+    If rowbytes Is Nothing OrElse rowbytes.Length <> bytelen Then ReDim rowbytes(bytelen - 1)
     If data.Length <> samplecount Then Throw New ApplicationException(sprintf("%s.DataHandler - array provided (%d) does not have the correct length (%d).", Me.GetType.Name, data.Length, samplecount))
     ' Reverses the caller's array in place, so the caller sees the flipped channel order
     ' afterwards.
     Array.Reverse(data)
-    Buffer.BlockCopy(data, 0, data8, 0, 2 * data.Length)
+    Buffer.BlockCopy(data, 0, rowbytes, 0, 2 * data.Length)
     If bigendian Then
       Dim tmp As Byte
-      For i = 0 To data8.Length - 2 Step 2
-        tmp = data8(i)
-        data8(i) = data8(i + 1)
-        data8(i + 1) = tmp
+      For i = 0 To rowbytes.Length - 2 Step 2
+        tmp = rowbytes(i)
+        rowbytes(i) = rowbytes(i + 1)
+        rowbytes(i + 1) = tmp
       Next
     End If
-    data8(data8.Length - 2) = &HFE
-    data8(data8.Length - 1) = &HFE
-    clientSocket.Send(data8)
+    rowbytes(rowbytes.Length - 2) = &HFE
+    rowbytes(rowbytes.Length - 1) = &HFE
+    clientSocket.Send(rowbytes)
   End Sub
 
   WriteOnly Property spectrum(Optional offset As Double = 0, Optional scale As Double = 1) As Double()
     Set(value As Double())
-      Static s8 As Int16(), aabyte() As Byte, daca As Double()
+      Static codes As Int16(), rowbytes() As Byte
       Dim samplecount As Integer = ExportedChannelCount * ReceiverCount, bytelen As Integer = 2 * samplecount + 2
-      If s8 Is Nothing OrElse s8.Length <> samplecount Then
-        ReDim s8(samplecount - 1) : ReDim aabyte(bytelen - 1)
-        ReDim daca(samplecount - 1)
+      If codes Is Nothing OrElse codes.Length <> samplecount Then
+        ReDim codes(samplecount - 1) : ReDim rowbytes(bytelen - 1)
         ' The FE FE trailer is written only when the buffers are sized. Later sends copy only the
         ' samples, so it stays in place.
-        Array.Copy(RSSBase.fefe, 0, aabyte, aabyte.Length - 2, 2)
+        Array.Copy(RSSBase.fefe, 0, rowbytes, rowbytes.Length - 2, 2)
         printf("RSS.RSSServer.spectrum - chan count %d; rcvrs x cc %d; byte len %d", ExportedChannelCount, samplecount, bytelen)
-      End If
-      If ReceiverCount = 2 Then
       End If
       If value.Length <> samplecount Then Throw New ArgumentException(sprintf("%s.DataHandler - array provided (%d) does not have the correct length (%d).", Me.GetType.Name, value.Length, samplecount))
       ' Unlike SPSWriter, scale multiplies bitmax alone, not the bitmin to bitmax range.
       Dim sbs = scale * bitmax
       For i = 0 To samplecount - 1
-        s8(i) = Math.Max(bitmin, Math.Min(sbs * (value(i) + offset), bitmax))
+        codes(i) = Math.Max(bitmin, Math.Min(sbs * (value(i) + offset), bitmax))
       Next
-      Array.Reverse(s8)
+      Array.Reverse(codes)
       ' Each sample is sent big-endian, after the channel order has been reversed.
-      For i = 0 To s8.Length - 1 : s8(i) = IPAddress.HostToNetworkOrder(s8(i)) : Next
-      Buffer.BlockCopy(s8, 0, aabyte, 0, aabyte.Length - 2)
-      clientSocket.Send(aabyte)
+      For i = 0 To codes.Length - 1 : codes(i) = IPAddress.HostToNetworkOrder(codes(i)) : Next
+      Buffer.BlockCopy(codes, 0, rowbytes, 0, rowbytes.Length - 2)
+      clientSocket.Send(rowbytes)
     End Set
   End Property
   Public Sub DataHandler(d() As Single, ByRef offset As Single, ByRef scale As Single, Optional bigendian As Boolean = False)
-    Static i201 As Int16()
-    If i201 Is Nothing Then ReDim i201(d.Length - 1)
+    Static codes As Int16()
+    If codes Is Nothing Then ReDim codes(d.Length - 1)
     For i = 0 To d.Length - 1
       ' Here scale is applied directly in counts, not relative to bitmax. The buffer is sized by
       ' the first call.
-      i201(i) = Math.Min(Math.Max(bitmin, (d(i) + offset) * scale), bitmax)
+      codes(i) = Math.Min(Math.Max(bitmin, (d(i) + offset) * scale), bitmax)
     Next
-    DataHandler(i201, bigendian)
+    DataHandler(codes, bigendian)
   End Sub
 
   Sub stopall()
@@ -490,8 +487,8 @@ Public Class RSSServer : Inherits TcpListener
     Get
       Return fovar
     End Get
-    Set(fochanged As Double)
-      fovar = fochanged
+    Set(value As Double)
+      fovar = value
     End Set
   End Property
 
