@@ -21,7 +21,6 @@ Public Class ObservatoryData
     Private SIDtransmitters() As String
     Private SIDfreqs() As Double
     Public Sub New(Optional ByVal p As String = Nothing, Optional ByVal fn As String = "ObservatoryLast.obs")
-        ' Agregar el código del constructor después de la llamada a InitializeComponent().
         MyBase.New()
         ' Index order is the file format: saved settings store list positions, and SIDfreqs must
         ' stay aligned entry for entry, so reordering either array changes what existing files
@@ -60,15 +59,15 @@ Public Class ObservatoryData
         ' With no usable file name the user picks one; cancelling leaves the settings and path
         ' unchanged.
         If String.IsNullOrEmpty(filename) OrElse Not My.Computer.FileSystem.FileExists(filename) Then
-            Dim ldlg As New OpenFileDialog
-            ldlg.CheckFileExists = True
-            ldlg.Filter = "Config files|*.obs"
-            ldlg.Title = "Observatory data"
-            ldlg.InitialDirectory = path
-            ldlg.RestoreDirectory = True
-            If ldlg.ShowDialog = Windows.Forms.DialogResult.OK Then
-                Dim fileinfo = My.Computer.FileSystem.GetFileInfo(ldlg.FileName)
-                filename = ldlg.FileName
+            Dim dialog As New OpenFileDialog
+            dialog.CheckFileExists = True
+            dialog.Filter = "Config files|*.obs"
+            dialog.Title = "Observatory data"
+            dialog.InitialDirectory = path
+            dialog.RestoreDirectory = True
+            If dialog.ShowDialog = Windows.Forms.DialogResult.OK Then
+                Dim fileinfo = My.Computer.FileSystem.GetFileInfo(dialog.FileName)
+                filename = dialog.FileName
                 path = fileinfo.DirectoryName
             Else
                 Exit Sub
@@ -156,10 +155,10 @@ Public Class ObservatoryData
                 ' saved with no transmitter selected, selects none.
                 Try
                     SIDTransmittersListBox.SelectedIndices.Clear()
-                    Dim strgcounter As String = XMLTag(dt, "sidtransmitters")
-                    Dim iarray() As String = strgcounter.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
-                    For Each strg In iarray
-                        SIDTransmittersListBox.SelectedIndices.Add(CInt(strg))
+                    Dim indexlist As String = XMLTag(dt, "sidtransmitters")
+                    Dim indices() As String = indexlist.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
+                    For Each index In indices
+                        SIDTransmittersListBox.SelectedIndices.Add(CInt(index))
                     Next
 
                     SIDSpanBox.Text = XMLTag(dt, "sidspan", True)
@@ -176,15 +175,15 @@ Public Class ObservatoryData
     End Sub
     Public Sub saveconfig(Optional ByVal filename As String = Nothing)
         If String.IsNullOrEmpty(filename) Then
-            Dim ldlg As New SaveFileDialog()
-            ldlg.CheckFileExists = True
-            ldlg.Filter = "observatory files|*.obs"
-            ldlg.Title = "Save observatory"
-            ldlg.CheckFileExists = 0
-            ldlg.AddExtension = True
-            ldlg.InitialDirectory = path
-            If ldlg.ShowDialog = Windows.Forms.DialogResult.OK Then
-                Dim fileinfo = My.Computer.FileSystem.GetFileInfo(ldlg.FileName)
+            Dim dialog As New SaveFileDialog()
+            dialog.CheckFileExists = True
+            dialog.Filter = "observatory files|*.obs"
+            dialog.Title = "Save observatory"
+            dialog.CheckFileExists = 0
+            dialog.AddExtension = True
+            dialog.InitialDirectory = path
+            If dialog.ShowDialog = Windows.Forms.DialogResult.OK Then
+                Dim fileinfo = My.Computer.FileSystem.GetFileInfo(dialog.FileName)
                 ' Only the name is kept here; the folder goes into path and is joined back below.
                 filename = fileinfo.Name
                 path = fileinfo.DirectoryName
@@ -193,33 +192,33 @@ Public Class ObservatoryData
             End If
         End If
         If Not String.IsNullOrEmpty(filename) Then
-            Dim stringo = ""
-            stringo &= XMLEnclose(ObserverBox.Text, "observer") & vbCrLf
-            stringo &= XMLEnclose(ObservatoryBox.Text, "observatory") & vbCrLf
-            stringo &= XMLEnclose(LocationBox.Text, "location") & vbCrLf
-            stringo &= XMLEnclose(LatitudeBox.Text, "latitude") & vbCrLf
-            stringo &= XMLEnclose(LongitudeBox.Text, "longitude") & vbCrLf
-            stringo &= XMLEnclose(TimeZoneBox.Text, "timezone") & vbCrLf
-            stringo &= XMLEnclose(EmailTextBox.Text, "email") & vbCrLf
+            Dim content = ""
+            content &= XMLEnclose(ObserverBox.Text, "observer") & vbCrLf
+            content &= XMLEnclose(ObservatoryBox.Text, "observatory") & vbCrLf
+            content &= XMLEnclose(LocationBox.Text, "location") & vbCrLf
+            content &= XMLEnclose(LatitudeBox.Text, "latitude") & vbCrLf
+            content &= XMLEnclose(LongitudeBox.Text, "longitude") & vbCrLf
+            content &= XMLEnclose(TimeZoneBox.Text, "timezone") & vbCrLf
+            content &= XMLEnclose(EmailTextBox.Text, "email") & vbCrLf
             ' These fields have no box on the form; they are written only when a loaded file
             ' supplied them, so they carry over from load to save.
             If data.banner0 IsNot Nothing Then
-                stringo &= XMLEnclose(data.banner0, "banner0") & vbCrLf
+                content &= XMLEnclose(data.banner0, "banner0") & vbCrLf
             End If
             If data.banner1 IsNot Nothing Then
-                stringo &= XMLEnclose(data.banner1, "banner1") & vbCrLf
+                content &= XMLEnclose(data.banner1, "banner1") & vbCrLf
             End If
             If data.antennaazimuth IsNot Nothing Then
-                stringo &= XMLEnclose(data.antennaazimuth, "antennaazimuth") & vbCrLf
+                content &= XMLEnclose(data.antennaazimuth, "antennaazimuth") & vbCrLf
             End If
             If data.antennaelevation IsNot Nothing Then
-                stringo &= XMLEnclose(data.antennaelevation, "antennaelevation") & vbCrLf
+                content &= XMLEnclose(data.antennaelevation, "antennaelevation") & vbCrLf
             End If
             If data.antennapolarization0 IsNot Nothing Then
-                stringo &= XMLEnclose(data.antennapolarization0, "antennapolarization0") & vbCrLf
+                content &= XMLEnclose(data.antennapolarization0, "antennapolarization0") & vbCrLf
             End If
             If data.antennapolarization1 IsNot Nothing Then
-                stringo &= XMLEnclose(data.antennapolarization1, "antennapolarization1") & vbCrLf
+                content &= XMLEnclose(data.antennapolarization1, "antennapolarization1") & vbCrLf
             End If
             filelast = My.Computer.FileSystem.GetName(filename)
             If Not String.IsNullOrEmpty(path) Then
@@ -231,18 +230,18 @@ Public Class ObservatoryData
             ' selected.
             Dim indexes = SIDTransmittersListBox.SelectedIndices
             If indexes.Count > 0 Then
-                Dim fff As String = indexes(0).ToString
+                Dim indexlist As String = indexes(0).ToString
                 Dim tmp As Integer
                 For tmp = 1 To indexes.Count - 1
-                    fff &= "," & indexes(tmp).ToString
+                    indexlist &= "," & indexes(tmp).ToString
                 Next
-                stringo &= XMLEnclose(fff, "sidtransmitters") & vbCrLf
+                content &= XMLEnclose(indexlist, "sidtransmitters") & vbCrLf
             End If
-            stringo &= XMLEnclose(SIDSpanBox.Text, "sidspan") & vbCrLf
-            stringo &= XMLEnclose(SIDBGBox.Text, "sidbg") & vbCrLf
+            content &= XMLEnclose(SIDSpanBox.Text, "sidspan") & vbCrLf
+            content &= XMLEnclose(SIDBGBox.Text, "sidbg") & vbCrLf
             ' Encoding.ASCII turns characters outside ASCII into "?", in names and email alike;
             ' loading uses the same encoding.
-            My.Computer.FileSystem.WriteAllText(filename, stringo, False, System.Text.Encoding.ASCII)
+            My.Computer.FileSystem.WriteAllText(filename, content, False, System.Text.Encoding.ASCII)
             Me.Text = sprintf("%s - %s", Me.Name, filename)
         End If
     End Sub
@@ -315,15 +314,15 @@ Public Class ObservatoryData
             e.Cancel = True
         End If
         ds()
-        Dim np As String
-        np = "ObservatoryLast.obs"
+        Dim lastobs As String
+        lastobs = "ObservatoryLast.obs"
         If Not String.IsNullOrEmpty(path) Then
-            np = My.Computer.FileSystem.CombinePath(path, np)
+            lastobs = My.Computer.FileSystem.CombinePath(path, lastobs)
         End If
         ' Every close writes the current state to ObservatoryLast.obs in path, or in the working
         ' directory when path is empty; Save still writes the file last loaded or saved by the user.
         Dim userfile As String = filelast
-        saveconfig(np)
+        saveconfig(lastobs)
         filelast = userfile
     End Sub
     Private Sub ObservatoryData_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.VisibleChanged
@@ -333,15 +332,15 @@ Public Class ObservatoryData
         End If
     End Sub
     Public Sub newpath(Optional ByVal initialpath As String = Nothing)
-        Dim ofr As New FolderBrowserDialog()
+        Dim dialog As New FolderBrowserDialog()
         If initialpath IsNot Nothing Then
-            ofr.SelectedPath = initialpath
+            dialog.SelectedPath = initialpath
         Else
-            ofr.SelectedPath = path
+            dialog.SelectedPath = path
         End If
-        ofr.Description = "Path for observatory data files"
-        If ofr.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            path = ofr.SelectedPath
+        dialog.Description = "Path for observatory data files"
+        If dialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            path = dialog.SelectedPath
             Debug.Print(path)
         End If
     End Sub
@@ -363,19 +362,18 @@ Public Class ObservatoryData
         ' A single value or an empty box returns Nothing; a non-numeric part makes CDbl throw to
         ' the caller.
         If tmparray.Length > 1 Then
-            Dim sidbg1(tmparray.Length - 1) As Double
-            Dim i4 As Integer
-            For i4 = 0 To tmparray.Length - 1
+            Dim bg(tmparray.Length - 1) As Double
+            Dim i As Integer
+            For i = 0 To tmparray.Length - 1
                 ' The box is in kHz; times 1000 gives Hz to match SIDfreqs.
-                sidbg1(i4) = CDbl(tmparray(i4)) * 1000.0
+                bg(i) = CDbl(tmparray(i)) * 1000.0
             Next
-            Return sidbg1
+            Return bg
         End If
         Return Nothing
     End Function
     Public Function sidstations() As String
         Dim tmp As String = Nothing
-        Dim counter As Integer = 0
         ' Names are joined by ", " in list order; the result is Nothing when nothing is selected.
         For Each x As Integer In SIDTransmittersListBox.SelectedIndices
             If tmp Is Nothing Then
@@ -383,7 +381,6 @@ Public Class ObservatoryData
             Else
                 tmp &= ", " & SIDTransmittersListBox.Items(x)
             End If
-            counter += 1
 
         Next
         Return tmp
