@@ -23,7 +23,7 @@ Public Class SID
 
     Public Sub New(ByVal specfreq1 As Double, ByVal specfreq2 As Double, ByVal specfreqcount As Double, _
                    ByVal filepath As String, ByVal inttime As Double, ByVal obst As ObservatoryData)
-        Dim i, j, frr0, frr2 As Integer
+        Dim i, firstbin, lastbin As Integer
         Dim freq() As Double
         'With info bin 1 at specfreq1 and bin specfreqcount at specfreq2 in arrays of length specfreqcount, 
         'obtain indices for the bin indices of each transmitter frequency.
@@ -62,17 +62,15 @@ Public Class SID
             ' Maps a frequency linearly onto bins, with bin 0 at specfreq1 and bin specfreqcount-1
             ' at specfreq2. The band is centre +- freq(1)/2. For example 0..1000 Hz over 101 bins
             ' with centre 500 and width 20 gives bins 49..51.
-            j = CInt(((freq(0) - freq(1) / 2 - specfreq1) / (specfreq2 - specfreq1)) * (specfreqcount - 1))
-            frr0 = j
-            j = CInt(((freq(0) + freq(1) / 2 - specfreq1) / (specfreq2 - specfreq1)) * (specfreqcount - 1))
-            frr2 = j
-            indices(i) = New Integer() {frr0, frr2}
+            firstbin = CInt(((freq(0) - freq(1) / 2 - specfreq1) / (specfreq2 - specfreq1)) * (specfreqcount - 1))
+            lastbin = CInt(((freq(0) + freq(1) / 2 - specfreq1) / (specfreq2 - specfreq1)) * (specfreqcount - 1))
+            indices(i) = New Integer() {firstbin, lastbin}
         Next
         If Not bg Is Nothing Then
             'background signal defined next
-            frr0 = CInt(((bg(0) - specfreq1)) / (specfreq2 - specfreq1) * (specfreqcount - 1))
-            frr2 = CInt(((bg(1) - specfreq1)) / (specfreq2 - specfreq1) * (specfreqcount - 1))
-            bgindices = New Integer() {frr0, frr2}
+            firstbin = CInt(((bg(0) - specfreq1)) / (specfreq2 - specfreq1) * (specfreqcount - 1))
+            lastbin = CInt(((bg(1) - specfreq1)) / (specfreq2 - specfreq1) * (specfreqcount - 1))
+            bgindices = New Integer() {firstbin, lastbin}
         End If
     End Sub
 
@@ -114,7 +112,6 @@ Public Class SID
 
     Public WriteOnly Property spectrum() As Double()
         Set(ByVal value As Double())
-            Dim write2file As New Text.StringBuilder
             Dim fileended As Date = Date.UtcNow
             Dim linestart As String
             Dim entrystart, ndx1, ndx2, ndx As Integer

@@ -88,7 +88,6 @@ Public Class SPSMerge
                 tempsub(i) = CShort(tempspectrum(i) * rm1)
             Next
             For i As Integer = 0 To .naxis1(0) - 1
-                Dim tempsum As Single = 0
                 Dim tempspec() As Short = .data(i)
                 For j As Integer = 0 To .naxis2 - 1
                     ' Integer arithmetic then clamping keeps the result in Short range: 32000
@@ -106,8 +105,7 @@ Public Class SPSMerge
     Public Sub frequencysegment(Optional ByVal decimation As Integer = 1, Optional ByVal clip As Integer = 1000000000)
         With writer
             Dim endindex As Integer
-            Dim tempdata() As Short
-            Dim tempsum, k, i As Integer
+            Dim tempsum, k As Integer
             ' Every row is averaged and cut on the width it had before the call.
             Dim width As Integer = .naxis2
             endindex = Math.Min(clip, width \ decimation)

@@ -1,8 +1,6 @@
 Option Strict On
 
 Imports System.IO
-Imports FFTWSharp
-Imports SDRPlay2RSS.Module1
 
 Namespace RSS
 Partial Public Class SPSReader
