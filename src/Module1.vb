@@ -62,16 +62,16 @@ Module Module1
 
         If n > 0 Then
 
-            Dim nn1, nn2, nn3, nn4 As Integer
-            nn1 = a.IndexOf(" ")
-            nn2 = a.IndexOf(".")
-            nn3 = a.IndexOf(",")
-            nn4 = a.IndexOf("_")
+            Dim blank, period, comma, underscore As Integer
+            blank = a.IndexOf(" ")
+            period = a.IndexOf(".")
+            comma = a.IndexOf(",")
+            underscore = a.IndexOf("_")
 
-            If Not nn1 < 0 Then n = Min(n, nn1)
-            If Not nn2 < 0 Then n = Min(n, nn2)
-            If Not nn3 < 0 Then n = Min(n, nn3)
-            If Not nn4 < 0 Then n = Min(n, nn4)
+            If Not blank < 0 Then n = Min(n, blank)
+            If Not period < 0 Then n = Min(n, period)
+            If Not comma < 0 Then n = Min(n, comma)
+            If Not underscore < 0 Then n = Min(n, underscore)
 
             ' n equal to the last index means no separator occurs before the final character.
             If n < 0 Or n = a.Length - 1 Then
@@ -364,7 +364,7 @@ Module Module1
     ''' h and x give lowercase hex, and o throws ArgumentException.
     ''' </summary>
     Function CFormatting(ByVal s As String, ByVal val As Integer, Optional ByVal padchar As Char = CChar("0")) As String
-        Dim ans As String
+        Dim letter As String
         Dim ichar As Integer
         Dim dpos() As Integer
         Dim digits As Integer
@@ -373,9 +373,9 @@ Module Module1
         If p < 0 Then
             Return s
         Else
-            Dim ss, tt, fmt As String
-            Dim sss As String = s.Substring(p)
-            dpos = {sss.IndexOf("d"c), sss.IndexOf("h"c), sss.IndexOf("x"c), sss.IndexOf("o"c)}
+            Dim before, after, fmt As String
+            Dim spec As String = s.Substring(p)
+            dpos = {spec.IndexOf("d"c), spec.IndexOf("h"c), spec.IndexOf("x"c), spec.IndexOf("o"c)}
             digits = 1000000
             ichar = -1
             For mi = 0 To dpos.Length - 1
@@ -390,20 +390,20 @@ Module Module1
             If ichar < 0 Then
                 Return s
             End If
-            ans = sss.Substring(digits, 1)
-            ss = s.Substring(0, p)
+            letter = spec.Substring(digits, 1)
+            before = s.Substring(0, p)
             Try
-                tt = s.Substring(p + digits + 1)
+                after = s.Substring(p + digits + 1)
             Catch ex As ArgumentOutOfRangeException
-                tt = ""
+                after = ""
             End Try
-            Select Case ans
+            Select Case letter
                 Case "d"
                     fmt = val.ToString
                 Case "h", "x"
                     fmt = Format(val, "x")
                 Case Else
-                    Throw New ArgumentException("Scripting.CFormatting - invalid or no formatting character: " + ans)
+                    Throw New ArgumentException("Scripting.CFormatting - invalid or no formatting character: " + letter)
             End Select
             ' digits is the letter's offset from "%"; 1 means no width was given.
             Select Case digits
@@ -411,10 +411,10 @@ Module Module1
                 Case Else
                     ' The width text must parse as an integer. PadLeft never truncates a longer
                     ' value.
-                    Dim b As Integer = CInt(sss.Substring(1, dpos(ichar) - 1))
-                    fmt = fmt.PadLeft(b, padchar)
+                    Dim width As Integer = CInt(spec.Substring(1, dpos(ichar) - 1))
+                    fmt = fmt.PadLeft(width, padchar)
             End Select
-            Return ss + fmt + tt
+            Return before + fmt + after
         End If
     End Function
 
@@ -496,18 +496,18 @@ Module Module1
             End If
             ' otherstring is the literal text following the format letter in this segment.
             Dim otherstring As String = w.Substring(digits + 1)
-            Dim ssstring As String = ""
+            Dim field As String = ""
             Dim prepend As String = ""
             Select Case formatchar
                 Case CChar("d"), CChar("i")
                     ' Only the magnitude is formatted here; any sign is added below, after zero
                     ' padding.
                     Dim lv As Long = Abs(CLng(values(i - 1)))
-                    ssstring = lv.ToString
+                    field = lv.ToString
                 Case CChar("H"), CChar("X"), CChar("h"), CChar("x")
-                    ssstring = Hex(CLng(values(i - 1)))
+                    field = Hex(CLng(values(i - 1)))
                     If formatchar = CChar("x") OrElse formatchar = CChar("h") Then
-                        ssstring = ssstring.ToLower
+                        field = field.ToLower
                     End If
                     If flagstring IsNot Nothing AndAlso flagstring.Contains("#") Then
                         Select Case formatchar
@@ -518,38 +518,38 @@ Module Module1
                         End Select
                     End If
                 Case CChar("o")
-                    ssstring = Oct(CInt(values(i - 1)))
+                    field = Oct(CInt(values(i - 1)))
                 Case CChar("s")
-                    ssstring = values(i - 1)
+                    field = values(i - 1)
                 Case CChar("f")
                     If flagstring Is Nothing Then
                         Dim av As Double = Abs(CDbl(values(i - 1)))
-                        ssstring = av.ToString("0.000000")
+                        field = av.ToString("0.000000")
                     Else
-                        Dim dstring As String = "0."
+                        Dim pattern As String = "0."
                         If decimalplaces > 0 Then
                             Dim decimaldigits As Integer = CInt(flagstring.Substring(flagstring.IndexOf("."c) + 1))
-                            dstring = dstring & Space(decimalplaces).Replace(CChar(" "), CChar("0"))
+                            pattern = pattern & Space(decimalplaces).Replace(CChar(" "), CChar("0"))
                         End If
                         Dim av As Double = Abs(CDbl(values(i - 1)))
-                        ssstring = av.ToString(dstring)
+                        field = av.ToString(pattern)
                     End If
             End Select
             ' Zero padding happens before the sign is added, so ("%05d", -42) gives "-00042".
             If zeroflag Then
-                ssstring = ssstring.PadLeft(lengthwanted, CChar("0"))
+                field = field.PadLeft(lengthwanted, CChar("0"))
             End If
-            ssstring = prepend & ssstring
+            field = prepend & field
             ' d, i and f formatted only the magnitude above, so they get their sign with or without
             ' flags.
             If digits > 0 OrElse "dif".Contains(formatchar) Then
                 ' String values never get a sign.
                 If Not values(i - 1).GetType.Name = "String" Then
                     If values(i - 1) < 0 Then
-                        ssstring = "-" & ssstring
+                        field = "-" & field
                     ElseIf plusflag Then
                         If CDbl(values(i - 1)) >= 0 Then
-                            ssstring = "+" & ssstring
+                            field = "+" & field
                         End If
                     End If
                 End If
@@ -560,22 +560,22 @@ Module Module1
                 If minusflag Then
                     ' ("%+6.2f", 3.14159) reaches this point as "+3.14" with width 6 and becomes
                     ' " +3.14".
-                    ssstring = ssstring.PadLeft(lengthwanted)
+                    field = field.PadLeft(lengthwanted)
                 Else
-                    ssstring = ssstring.PadRight(lengthwanted)
+                    field = field.PadRight(lengthwanted)
                 End If
             End If
-            s &= (ssstring & otherstring)
+            s &= (field & otherstring)
         Next
 
         ' Escapes are replaced after substitution, so they also act inside inserted %s values.
         ' "\n" becomes CR LF and "\c" becomes a bare CR.
-        Static ef() As String = New String() {"\a", "\b", "\f", "\n", "\c", "\t", "\v", "\p"}
-        Static c() As String = New String() {Chr(7), ControlChars.Back, ControlChars.FormFeed, ControlChars.NewLine,
+        Static escapes() As String = New String() {"\a", "\b", "\f", "\n", "\c", "\t", "\v", "\p"}
+        Static chars() As String = New String() {Chr(7), ControlChars.Back, ControlChars.FormFeed, ControlChars.NewLine,
                                              ControlChars.Cr, ControlChars.Tab, ControlChars.VerticalTab, "%"}
         Dim j As Integer
-        For j = 0 To ef.Length - 1
-            If s.Contains(ef(j)) Then s = s.Replace(ef(j), c(j))
+        For j = 0 To escapes.Length - 1
+            If s.Contains(escapes(j)) Then s = s.Replace(escapes(j), chars(j))
         Next
 
         Return s
