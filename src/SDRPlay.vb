@@ -182,13 +182,13 @@ Public Class SDRPlay
         End If
 
 
-        ' Builds of the API without mir_sdr_GetHwVersion are treated as hardware id 1. Other read
+        ' Builds of the API without mir_sdr_GetHwVersion are treated as an RSP1. Other read
         ' errors throw and are not caught here.
         Try
             If mir_sdr_GetHwVersion(hwver) <> mir_sdr_ErrT.mir_sdr_Success Then Throw New ArgumentException("SDRPlay.constructor - error reading hardware version.")
             Debug.Print("hwver - " & mir_sdr_GetHwVersion(hwver).ToString + ": " & hwver.ToString)
         Catch ex As EntryPointNotFoundException
-            hwver = 1
+            hwver = hwRSP1_ID
         End Try
         Debug.Print(hwver)
 
